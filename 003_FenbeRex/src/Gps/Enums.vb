@@ -1,0 +1,3 @@
+Namespace FenbeRex.GPS
+
+End Namespace
