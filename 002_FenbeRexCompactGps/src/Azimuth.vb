@@ -317,7 +317,7 @@ Public NotInheritable Class Azimuth
                 Return CardinalDirection.North
             ElseIf DecimalDegrees >= 11.25 And DecimalDegrees < 22.5 Then
                 Return CardinalDirection.NorthNorthEast
-            ElseIf DecimalDegrees >= 45 And DecimalDegrees < 56.25 Then
+            ElseIf DecimalDegrees >= 22.5 And DecimalDegrees < 56.25 Then
                 Return CardinalDirection.NorthEast
             ElseIf DecimalDegrees >= 56.25 And DecimalDegrees < 67.5 Then
                 Return CardinalDirection.EastNorthEast
@@ -392,10 +392,10 @@ Public NotInheritable Class Azimuth
                     hasDecimal = True
                     ' Hours and DecimalDegrees are written through Math.Abs, so the output
                     ' never shows a sign.
-                    format = format.Replace(replaceText, System.Math.Abs(Hours).ToString(str).ToString)
+                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str).ToString)
                 Else
                     format = format.Replace(replaceText, _
-                        System.Math.Abs(DecimalDegrees).ToString(str).ToString)
+                        System.Math.Abs(Hours).ToString(str).ToString)
                 End If
             End If
 
@@ -414,9 +414,9 @@ Public NotInheritable Class Azimuth
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
-                Else
                     format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str).ToString)
+                Else
+                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
                 End If
             End If
 

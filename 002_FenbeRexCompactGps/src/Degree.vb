@@ -357,10 +357,10 @@ Public NotInheritable Class Degree
 
                 If str.IndexOf(".") > -1 Then
                     hasDecimal = True
-                    format = format.Replace(replaceText, System.Math.Abs(Hours).ToString(str).ToString)
+                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str).ToString)
                 Else
                     format = format.Replace(replaceText, _
-                        System.Math.Abs(DecimalDegrees).ToString(str).ToString)
+                        System.Math.Abs(Hours).ToString(str).ToString)
                 End If
             End If
 
@@ -379,9 +379,9 @@ Public NotInheritable Class Degree
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
-                Else
                     format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str).ToString)
+                Else
+                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
                 End If
             End If
 

@@ -36,7 +36,7 @@ Public NotInheritable Class DilutionOfPrecision
             Return dValue
         End Get
     End Property
-    Public Function ToString() As String
+    Public Overrides Function ToString() As String
         ' For a value of 4 this gives "4 (Good)".
         Return CStr(Value) & " (" & Rating.ToString & ")"
     End Function

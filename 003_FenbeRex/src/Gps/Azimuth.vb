@@ -693,10 +693,10 @@ Namespace FenbeRex.GPS
         End Function
 
         Private Sub SetSexagesimal()
-            ' Same split as Azimuth.SetSexagesimal: Floor on a negative value gives hours one
-            ' lower, with minutes counted up from it.
-            lHours = Math.Floor(dDecimalDegrees)
-            Dim min As Double = (dDecimalDegrees - lHours) * 60
+            ' Hours are cut toward zero and the rest is counted as a magnitude, so -33.5 gives
+            ' hours -33 and minutes 30, as the Indicator setter and SetDecimalDegrees expect.
+            lHours = Math.Truncate(dDecimalDegrees)
+            Dim min As Double = Math.Abs(dDecimalDegrees - lHours) * 60
             lMinutes = Math.Floor(min)
             Dim sec As Double = (min - lMinutes) * 60
             dSeconds = sec

@@ -7,7 +7,7 @@ Namespace FenbeRex.Gps
     <Guid("C60C9D49-1BF4-40af-8B19-5D7FCAF4D90E"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)> _
     Public Interface IDistance
         <DispId(1)> _
-        Function Equals(ByVal value As Double, ByVal units As DistanceUnit, ByVal precision As Integer) As Boolean
+        Function Equals(ByVal value As Double, ByVal units As DistanceUnits, ByVal precision As Integer) As Boolean
         <DispId(2)> _
         Function ToFeet() As Distance
         <DispId(3)> _
