@@ -13,7 +13,7 @@ Imports Xheo.Licensing
 <Designer(GetType(SatelliteViewerDesigner)), _
 System.Drawing.ToolboxBitmap(GetType(SatelliteViewer), "ToolBoxBitmap.bmp"), _
 LicenseProvider(GetType(ExtendedLicenseProvider))> _
-Public Class SatelliteViewer
+Partial Public Class SatelliteViewer
     Inherits UserControl
 #Region " Class Members "
 
@@ -25,12 +25,12 @@ Public Class SatelliteViewer
 
     ''' <summary>
     ''' Cached chart offsets, indexed by Satellite.Index, so every Index must lie between 0 and
-    ''' 12. SatelliteX and SatelliteY hold pixel offsets from the centre, filled by
+    ''' 15. SatelliteX and SatelliteY hold pixel offsets from the centre, filled by
     ''' CalculateSatellite and read by OnPaint. The azimuth and elevation arrays are never read
     ''' here.
     ''' </summary>
-    Private SatelliteAzimuth(12), SatelliteElevation(12) As Double
-    Private SatelliteX(12), SatelliteY(12) As Single
+    Private SatelliteAzimuth(15), SatelliteElevation(15) As Double
+    Private SatelliteX(15), SatelliteY(15) As Single
     ''' <summary>
     ''' These initial values come from the size at field initialisation. SatelliteViewer_Resize,
     ''' which the constructor calls, overwrites them.
@@ -927,7 +927,7 @@ Public Class SatelliteViewer
                     i = s.Index
                     ' A satellite whose azimuth or elevation is exactly 0 or below is neither
                     ' drawn nor lined.
-                    If s.Azimuth.DecimalDegrees > 0 And s.Elevation > 0 Then
+                    If s.Azimuth.DecimalDegrees > 0 And s.Elevation.DecimalDegrees > 0 Then
                         If s.IsFixObtained Then
                             ' Fix lines are drawn in a separate loop before the icons, so the
                             ' icons cover the line ends at the satellite.
@@ -943,9 +943,9 @@ Public Class SatelliteViewer
                     i = s.Index
                     DrawX = CType(Me.pCenterX + Me.SatelliteX(i), Single)
                     DrawY = CType(Me.pCenterY + Me.SatelliteY(i), Single)
-                    If s.Azimuth.DecimalDegrees > 0 And s.Elevation > 0 Then
+                    If s.Azimuth.DecimalDegrees > 0 And s.Elevation.DecimalDegrees > 0 Then
                         Dim b As Brush, p As Pen
-                        ' b and p are assigned only for these four ratings.
+                        ' b and p are assigned for each of the five ratings.
                         Select Case s.SignalToNoiseRatio.Rating
                             Case SignalToNoiseRatioRating.None
                                 b = Me.oNoSignalBrush
@@ -956,7 +956,7 @@ Public Class SatelliteViewer
                             Case SignalToNoiseRatioRating.Moderate
                                 b = Me.oModerateSignalBrush
                                 p = Me.oModerateSignalOutlinePen
-                            Case SignalToNoiseRatioRating.Good
+                            Case SignalToNoiseRatioRating.Good, SignalToNoiseRatioRating.Excellent
                                 b = Me.oGoodSignalBrush
                                 p = Me.oGoodSignalOutlinePen
                         End Select
@@ -983,7 +983,7 @@ Public Class SatelliteViewer
                         If Me.IsSatellitePRCVisible Then
                             ' The PRC label is centred 16 pixels below the icon centre, just
                             ' under the 8 pixel half-height of the panels.
-                            DrawCenteredText(g, s.PRC.ToString(), _
+                            DrawCenteredText(g, s.PseudoRandomCode.ToString(), _
                                 Me.oPRCFont, Me.oPRCBrush, _
                                 DrawX, DrawY + 16)
                         End If
@@ -1035,7 +1035,7 @@ Public Class SatelliteViewer
             ' The distance from the centre is 90 minus the elevation: 90 degrees maps to the
             ' centre and 0 degrees to the rim. For example, with CenterX 129 and elevation 30,
             ' the radius is 60, and 60 * 129 / 90 = 86 pixels from the centre.
-            Radius = 90 - .Elevation
+            Radius = 90 - .Elevation.DecimalDegrees
 
             SatelliteX(.Index) = CType(Sin(RotationRadians) * Radius * (Me.CenterX / 90), Single)
             SatelliteY(.Index) = CType(Cos(RotationRadians) * Radius * (Me.CenterY / 90), Single)
@@ -1055,7 +1055,7 @@ Public Class SatelliteViewer
     Private Sub oReceiver_SatelliteChanged(ByVal sender As Object, _
             ByVal e As FenbeRex.GPS.SatelliteEventArgs) Handles oReceiver.SatelliteFixObtained, _
                                                                    oReceiver.SatelliteFixLost, _
-                                                                   oReceiver.SatellitePRCChanged, _
+                                                                   oReceiver.SatellitePseudoRandomCodeChanged, _
                                                                    oReceiver.SatelliteSignalToNoiseRatioChanged
         ' These changes affect only colour, fix lines or labels, which OnPaint reads directly,
         ' so repainting is enough.

@@ -9,7 +9,6 @@ Public NotInheritable Class Azimuth
     Inherits Angle
 
 #Region "Class Variables"
-    Private pIsImmutable As Boolean
     ' [145.L.010]
     Public Shared ReadOnly North As New Azimuth(0.0#, True)
     ' [145.L.011]

@@ -13,7 +13,7 @@ Public NotInheritable Class Datum
     Private pCode As String
 
     Public Sub New(ByVal name As String, ByVal code As String, ByVal ellipsoid As EllipsoidType)
-        Me.pType = Type
+        Me.pType = DatumType.UserDefined
         Me.pEllipsoid = FenbeRex.Gps.Geodesy.GetEllipsoid(ellipsoid)
         Me.pName = name
         Me.pCode = code

@@ -1203,6 +1203,7 @@ Public NotInheritable Class Device
     ''' </summary>
     Private Sub OnTimeout(ByVal state As Object)
         Try
+            RaiseEvent Timeout(Me, EventArgs.Empty)
             SwitchBaudRate()
 
         Catch ex As Exception

@@ -45,6 +45,10 @@ Friend Class GarminBinaryInterpreter
     Public Event FixLost As EventHandler Implements IGpsDataInterpreter.FixLost
 
     Public Event ErrorOccurred As ErrorEventHandler Implements IGpsDataInterpreter.ErrorOccurred
+    Public Event AltitudeChanged As DistanceEventHandler Implements IGpsDataInterpreter.AltitudeChanged
+    Public Event BearingChanged As AzimuthEventHandler Implements IGpsDataInterpreter.BearingChanged
+    Public Event SpeedChanged As SpeedEventHandler Implements IGpsDataInterpreter.SpeedChanged
+    Public Event VerticalSpeedChanged As SpeedEventHandler Implements IGpsDataInterpreter.VerticalSpeedChanged
 
 
 #End Region
@@ -1475,8 +1479,10 @@ Friend Class GarminBinaryInterpreter
 
     Private Function ParsePositionDouble(ByVal data() As Byte, ByVal startIndex As Integer) As Position
         Try
-            Dim latitude As Double = GetDouble(data, startIndex) * (180 / (2 ^ 31))
-            Dim longitude As Double = GetDouble(data, startIndex) * (180 / (2 ^ 31))
+            ' A D800 position is two doubles in radians, latitude then longitude. GetDouble
+            ' moves startIndex on by 8, so the second call reads the longitude.
+            Dim latitude As Double = GetDouble(data, startIndex) * (180 / Math.PI)
+            Dim longitude As Double = GetDouble(data, startIndex) * (180 / Math.PI)
             Return New Position(latitude, longitude)
         Catch ex As Exception
             Throw New ParsingException("Unable to convert byte  As Byte() into waypoint latitude and longitude.", ex)

@@ -17,6 +17,17 @@ Friend Class GarminTextInterpreter
     Public Event PositionReceived(ByVal sender As Object, ByVal e As PositionEventArgs) Implements IGpsDataInterpreter.PositionReceived
     Public Event AltitudeChanged(ByVal sender As Object, ByVal e As DistanceEventArgs) Implements IGpsDataInterpreter.AltitudeChanged
     Public Event ParsingErrorOccurred(ByVal sender As Object, ByVal e As ParsingErrorEventArgs) Implements IGpsDataInterpreter.ParsingErrorOccurred
+    Public Event FixLost As EventHandler Implements IGpsDataInterpreter.FixLost
+    Public Event FixMethodChanged As FixMethodEventHandler Implements IGpsDataInterpreter.FixMethodChanged
+    Public Event FixModeChanged As FixModeEventHandler Implements IGpsDataInterpreter.FixModeChanged
+    Public Event FixObtained As EventHandler Implements IGpsDataInterpreter.FixObtained
+    Public Event FixQualityChanged As FixQualityEventHandler Implements IGpsDataInterpreter.FixQualityChanged
+    Public Event HorizontalErrorChanged As PositionErrorEventHandler Implements IGpsDataInterpreter.HorizontalErrorChanged
+    Public Event PositionErrorChanged As PositionErrorEventHandler Implements IGpsDataInterpreter.PositionErrorChanged
+    Public Event VerticalErrorChanged As PositionErrorEventHandler Implements IGpsDataInterpreter.VerticalErrorChanged
+    Public Event WaypointDownloadBegins As EventHandler Implements IGpsDataInterpreter.WaypointDownloadBegins
+    Public Event WaypointDownloadEnds As EventHandler Implements IGpsDataInterpreter.WaypointDownloadEnds
+    Public Event WaypointDownloaded As WaypointEventHandler Implements IGpsDataInterpreter.WaypointDownloaded
     ''' <summary>
     ''' Parse and ParseSentence both use Receiver, so it must be set before any data arrives.
     ''' </summary>
@@ -189,6 +200,9 @@ Friend Class GarminTextInterpreter
 
     Public Sub Start() Implements IGpsDataInterpreter.Start
 
+    End Sub
+
+    Public Sub Dispose() Implements IGpsDataInterpreter.Dispose
     End Sub
 
     Dim pLastProcessedSentence As String

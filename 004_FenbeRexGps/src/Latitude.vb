@@ -1,7 +1,6 @@
 Option Strict On
 Option Explicit On
 
-Namespace FenbeRex.Gps
 ''' <summary>
 ''' Keeps DecimalDegrees within -90 to 90 by normalizing every assignment, and sets Hemisphere from
 ''' its sign. The shared members are built through the Friend constructor with the immutable flag
@@ -601,4 +600,3 @@ Public Class Latitude
         info.AddValue("Hemisphere", Me.Hemisphere)
     End Sub
 End Class
-End Namespace

@@ -11,11 +11,6 @@ Public Class Longitude : Inherits Angle
     ''' A new instance starts East, matching the rule that zero and positive values are East.
     ''' </summary>
     Dim lHemisphere As LongitudeHemisphere = LongitudeHemisphere.East
-    ''' <summary>
-    ''' This flag is set only by the Friend constructor, which the shared instances below call
-    ''' with True.
-    ''' </summary>
-    Dim pIsImmutable As Boolean
 
     'Constants
     Public Shared ReadOnly PrimeMeridian As New Longitude(0.0#, True)

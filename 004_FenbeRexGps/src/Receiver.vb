@@ -797,9 +797,9 @@ Public NotInheritable Class Receiver
   ''' when the value differs from the stored one.
   ''' </summary>
   Friend Sub SetPosition(ByVal value As Position)
-    ' A pending WaitForPosition is satisfied only when both latitude and longitude are non-zero.
-    ' A reading of exactly 0 on either axis leaves the wait running.
-    If bIsWaitingForPosition And value.Latitude.DecimalDegrees <> 0 And value.Longitude.DecimalDegrees <> 0 Then
+    ' A position counts as obtained, and ends a pending WaitForPosition, only when both latitude
+    ' and longitude are non-zero. A reading of exactly 0 on either axis leaves the wait running.
+    If value.Latitude.DecimalDegrees <> 0 And value.Longitude.DecimalDegrees <> 0 Then
       bIsPositionObtained = True
       bIsWaitingForPosition = False
     End If

@@ -718,6 +718,9 @@ Friend NotInheritable Class SerialPort
                 ' Timeouts are applied only after the handle is known to be valid. SetTimeout
                 ' itself returns without effect on an invalid handle.
                 SetTimeout()
+                ' The flag is set before the monitor thread starts, because MonitorState
+                ' polls only while it is True.
+                bIsPortOpen = True
                 ' Start a new thread to watch for any state changes
                 SerialPortMonitorThread = New Thread(AddressOf MonitorState)
                 With SerialPortMonitorThread
@@ -728,11 +731,6 @@ Friend NotInheritable Class SerialPort
                     Thread.Sleep(0)
                 End With
 
-                ' Setting this flag to True after we have created the monitor thread
-                ' allows us to keep those threads from running when the Com port can 
-                ' not be instantiated
-
-                bIsPortOpen = True
                 ' Connected is raised only after a valid handle is configured. A failed
                 ' CreateFileW raises Disconnected and then throws, with no Connecting
                 ' counterpart undone.

@@ -70,6 +70,12 @@ Friend Class TrialForm
         'genereate full path to license file
             LicensePath = "\Windows\Isw_uninst" + ("T" + "estCFmBeginPrimaryPrivateReadonlyAndTemporaryExclude").Substring(4, 3) + "PIr8" + CStr(11) + ".tmp"
             LicensePath = LicensePath.Replace("CFmPIr", "__")
+            ' Mono on Unix takes "\" as part of a file name, so the file would land in whatever the
+            ' current directory is. There the path is kept below ~/.mono, beside Mono's registry.
+            If Path.DirectorySeparatorChar <> "\"c Then
+                LicensePath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".mono", LicensePath.Replace("\"c, "/"c).TrimStart("/"c))
+                Directory.CreateDirectory(Path.GetDirectoryName(LicensePath))
+            End If
 
         'get the name of the computer
             ComputerName = System.Net.Dns.GetHostName

@@ -1,0 +1,71 @@
+''' <summary>
+''' The Receiver's jobs behind its licence check: data goes in through the interpreters that the
+''' Receiver creates for itself, and the Receiver's readings, events and waits are checked.
+''' </summary>
+<Collection("Receiver")>
+Public Class ReceiverTests
+
+    Private Shared Function SampleLog(<System.Runtime.CompilerServices.CallerFilePath> Optional ByVal here As String = "") As String
+        Return System.IO.File.ReadAllText(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(here), "..", "..", "stubs", "data", "sample.nmea"))
+    End Function
+
+    <Fact>
+    Public Sub RecordedNmeaLogLeavesTheReadingsItsSentencesCarry()
+        Dim r As New Receiver()
+        Dim log As String = SampleLog()
+        Assert.Equal(log.Length, NmeaInterpreterTests.Feed(r, log))
+        ' GGA
+        Assert.Equal(48.1173, Receiver.Position.Latitude.DecimalDegrees, 4)
+        Assert.Equal(11.516667, Receiver.Position.Longitude.DecimalDegrees, 5)
+        Assert.Equal(545.4, Receiver.Altitude.Value, 3)
+        Assert.Equal(FixQuality.DifferentialGpsFix, r.FixQuality)
+        Assert.Equal(120, r.DifferentialGps.StationId)
+        ' GSA and GSV
+        Assert.Equal(FixMethod.Fix3D, r.FixMethod)
+        Assert.Equal(1.5, Receiver.VerticalDilutionOfPrecision.Value, 3)
+        Assert.Equal(10, r.Satellites.TrackedCount)
+        Assert.Equal(8, r.Satellites.FixedCount)
+        Assert.Equal(31, r.Satellites(7).PseudoRandomCode)
+        Assert.True(r.Satellites(7).IsFixObtained)
+        Assert.False(r.Satellites(8).IsFixObtained)
+        ' RMC and VTG
+        Assert.Equal(New Date(2026, 12, 15, 12, 35, 19), r.UtcDateTime)
+        Assert.Equal(22.4, Receiver.Speed.Value, 3)
+        Assert.Equal(84.4, Receiver.Bearing.DecimalDegrees, 3)
+        Assert.Equal(LongitudeHemisphere.West, r.MagneticVariation.Hemisphere)
+        ' RMB and PGRME
+        Assert.Equal(RecommendedSteeringDirection.Left, r.CrossTrackError.RecommendedSteeringDirection)
+        Assert.Equal("004", r.DestinationWaypoint.Name)
+        Assert.Equal(48.287333, r.DestinationWaypoint.Latitude.DecimalDegrees, 5)
+        Assert.Equal(45.0, r.VerticalPositionError.Value.Value, 3)
+    End Sub
+
+    <Fact>
+    Public Sub GarminTextSentenceGivesTimePositionAltitudeSpeedBearingAndVerticalSpeed()
+        Dim r As New Receiver()
+        Dim climb As Speed = Nothing
+        AddHandler r.GarminTextInterpreter.VerticalSpeedChanged, Sub(s, e) climb = e.Speed
+        Dim yy As String = (Date.Now.Year Mod 100).ToString("00")
+        Dim sentence As String = "@" & yy & "1215123519N4807038W01131000G015-00545E0123N0045D0150" & vbCrLf
+        Assert.Equal(sentence.Length, r.GarminTextInterpreter.Parse(System.Text.Encoding.ASCII.GetBytes(sentence), False))
+        Assert.Equal(New Date(2000 + CInt(yy), 12, 15, 12, 35, 19), r.UtcDateTime)
+        Assert.Equal(48.1173, Receiver.Position.Latitude.DecimalDegrees, 4)
+        Assert.Equal(-11.516667, Receiver.Position.Longitude.DecimalDegrees, 5)
+        Assert.Equal(-545.0, Receiver.Altitude.Value, 3)
+        Assert.Equal(13.0973, Receiver.Speed.ToMetersPerSecond().Value, 3)
+        Assert.Equal(69.9047, Receiver.Bearing.DecimalDegrees, 3)
+        Assert.Equal(-1.5, climb.Value, 3)
+    End Sub
+
+    <Fact>
+    Public Sub WaitsForFixAndPositionAreTrueOnlyOnceTheyHaveBeenParsed()
+        Dim r As New Receiver()
+        Assert.False(r.WaitForFix(300))
+        Assert.False(r.WaitForPosition(300))
+        NmeaInterpreterTests.Feed(r, "$GPGGA,101530.00,3352.2740,S,15112.4620,W,1,07,1.3,85.2,M,22.1,M,,*5E" & vbCrLf)
+        Assert.True(r.IsPositionObtained)
+        Assert.True(r.WaitForFix(300))
+        Assert.True(r.WaitForPosition(300))
+    End Sub
+
+End Class
