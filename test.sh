@@ -2,5 +2,9 @@
 # Builds every part, stub, test and example, then runs every test (under Xvfb, through Mono).
 set -e
 cd "$(dirname "$0")"
+make -s -C stubs/coredll
+export LD_LIBRARY_PATH="$PWD/stubs/coredll${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+# Mono's registry: every Receiver writes the detected-devices key there.
+export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$(mktemp -d)}"
 dotnet build FenbeRex.sln
 xvfb-run -a dotnet test FenbeRex.sln --no-build

@@ -4,7 +4,8 @@
 #   stubs/gps-device.sh garmin [waypoint file]                         plays a Garmin binary unit
 # The host's end of the line is $GPS_PORT (default /tmp/gpsA); point a port at it with
 # FENBEREX_COM3=/tmp/gpsA (see stubs/coredll). The unit talks on $GPS_DEVICE_END (/tmp/gpsB).
-# Runs until killed (Ctrl-C), then removes both ends.
+# Runs until killed (Ctrl-C or kill <pid>), or until a Garmin unit is told to power off;
+# then both ends go.
 set -e
 here="$(cd "$(dirname "$0")" && pwd)"
 mode="${1:-nmea}"; shift || true
@@ -19,7 +20,11 @@ exe="${FENBEREX_OUT:+$FENBEREX_OUT/bin/GpsDevice}"; exe="${exe:-$here/GpsDevice/
 [ -f "$exe" ] || dotnet build "$here/GpsDevice/GpsDevice.vbproj" >/dev/null
 socat pty,raw,echo=0,link="$port" pty,raw,echo=0,link="$far" &
 socat_pid=$!
-trap 'kill $socat_pid 2>/dev/null; wait $socat_pid 2>/dev/null' EXIT
+unit_pid=
+trap 'kill $unit_pid $socat_pid 2>/dev/null; wait 2>/dev/null' EXIT
+trap 'exit 130' INT TERM
 for _ in $(seq 50); do [ -e "$port" ] && [ -e "$far" ] && break; sleep 0.1; done
 echo "GPS unit ($mode, $data) on $port"
-mono "$exe" "$mode" "$far" "$data" "$@"
+mono "$exe" "$mode" "$far" "$data" "$@" &
+unit_pid=$!
+wait $unit_pid

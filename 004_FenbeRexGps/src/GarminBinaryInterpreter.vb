@@ -447,10 +447,10 @@ Friend Class GarminBinaryInterpreter
             Case Else
                 data(0) = DLE
                 Select Case Receiver.Device.LinkProtocolType
-                    ' Both link protocols write 12 (0x0C). With an unidentified link protocol,
-                    ' byte 1 stays 0.
-                    Case LinkProtocolType.GarminL001 : data(1) = 12
-                    Case LinkProtocolType.GarminL002 : data(1) = &HC
+                    ' Both link protocols acknowledge with the ACK id (6). With an unidentified
+                    ' link protocol, byte 1 stays 0.
+                    Case LinkProtocolType.GarminL001 : data(1) = ACK
+                    Case LinkProtocolType.GarminL002 : data(1) = ACK
                 End Select
                 data(2) = &H2
                 data(3) = id
@@ -1506,6 +1506,8 @@ Friend Class GarminBinaryInterpreter
             Select Case Receiver.Device.LinkProtocolType
                 Case LinkProtocolType.GarminL001
                     Select Case recordTypeId
+                        ' A transfer-complete record ends a command; its data holds the command code.
+                        Case &HC : id = GarminRecordType.Command
                         Case &H1F : id = GarminRecordType.Almanac
                         Case &HA : id = GarminRecordType.Command
                         Case &HE : id = GarminRecordType.DateTime
@@ -1521,6 +1523,7 @@ Friend Class GarminBinaryInterpreter
                     End Select
                 Case LinkProtocolType.GarminL002
                     Select Case recordTypeId
+                        Case &HC : id = GarminRecordType.Command
                         Case &H4 : id = GarminRecordType.Almanac
                         Case &HB : id = GarminRecordType.Command
                         Case &H14 : id = GarminRecordType.DateTime

@@ -2,7 +2,8 @@ Imports System.Globalization
 Imports System.Text
 ''' <summary>
 ''' Reads NMEA-0183 sentences: "$", a talker and sentence id, comma-separated fields, "*", two
-''' hex digits of checksum and CR LF.
+''' hex digits of checksum and CR LF (a bare CR or LF also ends a sentence). Only this interpreter
+''' fills Receiver.Satellites and Receiver.DifferentialGps.
 ''' </summary>
 Friend Class NmeaInterpreter
     Implements IGpsDataInterpreter

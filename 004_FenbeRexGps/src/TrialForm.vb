@@ -71,7 +71,7 @@ Friend Class TrialForm
             LicensePath = "\Windows\Isw_uninst" + ("T" + "estCFmBeginPrimaryPrivateReadonlyAndTemporaryExclude").Substring(4, 3) + "PIr8" + CStr(11) + ".tmp"
             LicensePath = LicensePath.Replace("CFmPIr", "__")
             ' Mono on Unix takes "\" as part of a file name, so the file would land in whatever the
-            ' current directory is. There the path is kept below ~/.mono, beside Mono's registry.
+            ' current directory is. There the same path is taken below the user's ~/.mono.
             If Path.DirectorySeparatorChar <> "\"c Then
                 LicensePath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".mono", LicensePath.Replace("\"c, "/"c).TrimStart("/"c))
                 Directory.CreateDirectory(Path.GetDirectoryName(LicensePath))

@@ -1,3 +1,4 @@
+' Stand-in GPS unit on a serial line, for the tests and the README runs (started by ../gps-device.sh).
 Imports System.IO
 Imports System.Text
 Imports System.Threading
@@ -200,13 +201,14 @@ Module GpsDevice
                                     nextPvt = DateTime.MaxValue
                             End Select
                         Case Else
-                            Console.WriteLine("packet {0} acknowledged", p.Id)
+                            Console.WriteLine("host packet {0} acknowledged", p.Id)
                     End Select
                 End If
             End If
             If inFlight IsNot Nothing AndAlso DateTime.UtcNow >= deadline Then
                 If tries < Attempts Then
                     tries += 1 : deadline = DateTime.UtcNow.AddMilliseconds(ResendAfterMs)
+                    Console.WriteLine("packet {0} not acknowledged: sent again", inFlight(1))
                     Write(inFlight)
                 Else
                     Console.WriteLine("packet {0} never acknowledged", inFlight(1))

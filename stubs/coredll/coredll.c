@@ -172,7 +172,7 @@ EXPORT int CreateFileW(const char *lpFileName, int dwDesiredAccess, int dwShareM
     const char *path = port_path(lpFileName);
     if (!path) { fail(ERROR_FILE_NOT_FOUND); return INVALID_HANDLE_VALUE; }
     int rd = (dwDesiredAccess & (int)0x80000000) != 0, wr = (dwDesiredAccess & 0x40000000) != 0;
-    int fd = open(path, (rd && wr) ? O_RDWR : wr ? O_WRONLY : O_RDONLY, 0);
+    int fd = open(path, ((rd && wr) ? O_RDWR : wr ? O_WRONLY : O_RDONLY) | O_NOCTTY, 0);
     if (fd < 0) { fail(errno == ENOENT ? ERROR_FILE_NOT_FOUND : ERROR_ACCESS_DENIED); return INVALID_HANDLE_VALUE; }
     if (fd >= MAX_HANDLES) { close(fd); fail(ERROR_GEN_FAILURE); return INVALID_HANDLE_VALUE; }
     /* Share mode 0 asks for the port alone: a second open fails while the first holds it. */
@@ -329,9 +329,13 @@ EXPORT int PurgeComm(int hFile, int dwFlags)
     struct handle *p = get(hFile);
     if (!p || p->is_event) return fail(ERROR_INVALID_HANDLE);
     if (p->is_tty) {
-        if ((dwFlags & PURGE_RXCLEAR) && (dwFlags & PURGE_TXCLEAR)) tcflush(hFile, TCIOFLUSH);
+        /* Only bytes the port still holds are discarded. A pseudo-terminal holds none once
+           written (TIOCOUTQ is 0), and tcflush would reach into the far end's input instead. */
+        int pending = 0;
+        int tx = (dwFlags & PURGE_TXCLEAR) && ioctl(hFile, TIOCOUTQ, &pending) == 0 && pending > 0;
+        if ((dwFlags & PURGE_RXCLEAR) && tx) tcflush(hFile, TCIOFLUSH);
         else if (dwFlags & PURGE_RXCLEAR) tcflush(hFile, TCIFLUSH);
-        else if (dwFlags & PURGE_TXCLEAR) tcflush(hFile, TCOFLUSH);
+        else if (tx) tcflush(hFile, TCOFLUSH);
     }
     return 1;
 }

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Text
 Imports System.Threading
 Imports FenbeRex.Gps
 
@@ -14,45 +13,35 @@ Friend NotInheritable Class SerialLine
 
     Private Shared Counter As Integer
     Private ReadOnly Socat, Unit As Process
-    Private ReadOnly UnitOutput As New StringBuilder
+    Private ReadOnly Stem As String
     Public ReadOnly Port As ComPort
 
     Public Sub New(ByVal port As ComPort, Optional ByVal mode As String = Nothing, Optional ByVal dataFile As String = Nothing)
         Me.Port = port
-        Dim stem As String = Path.Combine(Path.GetTempPath(), "fenberex-" & Process.GetCurrentProcess().Id & "-" & Interlocked.Increment(Counter))
-        Socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0}-A pty,raw,echo=0,link={0}-B", stem)) With {.UseShellExecute = False})
+        Stem = Path.Combine(Path.GetTempPath(), "fenberex-" & Process.GetCurrentProcess().Id & "-" & Interlocked.Increment(Counter))
+        Socat = Process.Start(New ProcessStartInfo("socat", String.Format("pty,raw,echo=0,link={0}-A pty,raw,echo=0,link={0}-B", Stem)) With {.UseShellExecute = False})
         Dim deadline As DateTime = DateTime.Now.AddSeconds(5)
-        Do Until File.Exists(stem & "-A") AndAlso File.Exists(stem & "-B")
+        Do Until File.Exists(Stem & "-A") AndAlso File.Exists(Stem & "-B")
             If DateTime.Now > deadline Then Throw New TimeoutException("socat made no pseudo-terminals")
             Thread.Sleep(50)
         Loop
         If mode IsNot Nothing Then
             Dim here As String = AppDomain.CurrentDomain.BaseDirectory
             Dim start As New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}-B"" ""{3}"" 200",
-                Path.Combine(here, "GpsDevice.exe"), mode, stem, Path.Combine(here, "data", dataFile))) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+                Path.Combine(here, "GpsDevice.exe"), mode, Stem, Path.Combine(here, "data", dataFile))) With {.UseShellExecute = False, .RedirectStandardOutput = True}
             Unit = Process.Start(start)
-            AddHandler Unit.OutputDataReceived, Sub(s, e)
-                                                    SyncLock UnitOutput
-                                                        UnitOutput.AppendLine(e.Data)
-                                                    End SyncLock
-                                                End Sub
-            Unit.BeginOutputReadLine()
+            Unit.BeginOutputReadLine()   ' its log is read and dropped
         End If
-        Environment.SetEnvironmentVariable("FENBEREX_" & port.ToString(), stem & "-A")
+        Environment.SetEnvironmentVariable("FENBEREX_" & port.ToString(), Stem & "-A")
     End Sub
-
-    ''' <summary>What the stand-in unit has logged so far.</summary>
-    Public Function UnitLog() As String
-        SyncLock UnitOutput
-            Return UnitOutput.ToString()
-        End SyncLock
-    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("FENBEREX_" & Port.ToString(), Nothing)
         For Each p As Process In New Process() {Unit, Socat}
             If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill() : p.WaitForExit(3000)
         Next
+        File.Delete(Stem & "-A")
+        File.Delete(Stem & "-B")
     End Sub
 
     ''' <summary>

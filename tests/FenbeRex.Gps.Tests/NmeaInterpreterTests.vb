@@ -1,10 +1,10 @@
 ''' <summary>
 ''' NMEA-0183 sentences fed to the NmeaInterpreter that a Receiver creates for itself (its
 ''' NmeaInterpreter field), as the Receiver's own parse path calls it; the Receiver's readings and
-''' events are then checked. Receiver keeps many readings in Shared fields, so the classes that
-''' use a Receiver run one at a time (collection "Receiver").
+''' events are then checked. Receiver keeps many readings in Shared fields, so every class that
+''' makes a Receiver joins the one collection (named for the serial-line tests) and none run at once.
 ''' </summary>
-<Collection("Receiver")>
+<Collection("Serial line")>
 Public Class NmeaInterpreterTests
 
     Friend Shared Function Feed(ByVal r As Receiver, ByVal text As String) As Integer

@@ -2,7 +2,7 @@
 ''' The Receiver's jobs behind its licence check: data goes in through the interpreters that the
 ''' Receiver creates for itself, and the Receiver's readings, events and waits are checked.
 ''' </summary>
-<Collection("Receiver")>
+<Collection("Serial line")>
 Public Class ReceiverTests
 
     Private Shared Function SampleLog(<System.Runtime.CompilerServices.CallerFilePath> Optional ByVal here As String = "") As String
