@@ -4,9 +4,6 @@
 ''' </summary>
 Public Class Distance
 
-    Public Event ValueChanged As DistanceEventHandler
-    Public Event UnitsChanged As DistanceEventHandler
-
     Private dValue As Double
     Private lUnits As DistanceUnit
 
@@ -32,10 +29,6 @@ Public Class Distance
     Public Sub New()
     End Sub
 
-    Public Sub New(ByVal Value As Double)
-        Me.New(Value, DistanceUnit.Meters)
-    End Sub
-
     Public Sub New(ByVal Value As Double, ByVal Units As DistanceUnit)
         dValue = Value
         lUnits = Units
@@ -59,11 +52,6 @@ Public Class Distance
         Catch ex As Exception
             Throw New GpsException(InvalidFormatError, ex)
         End Try
-    End Sub
-
-    Public Sub New(ByVal Value As Double, ByVal Units As String)
-        dValue = Value
-        lUnits = ParseUnits(Units)
     End Sub
 
     Private Shared Function ParseUnits(ByVal units As String) As DistanceUnit
@@ -108,26 +96,6 @@ Public Class Distance
         Return ToUnits(DistanceUnit.Meters)
     End Function
 
-    Public Function ToKilometers() As Distance
-        Return ToUnits(DistanceUnit.Kilometers)
-    End Function
-
-    Public Function ToStatuteMiles() As Distance
-        Return ToUnits(DistanceUnit.StatuteMiles)
-    End Function
-
-    Public Function ToNauticalMiles() As Distance
-        Return ToUnits(DistanceUnit.NauticalMiles)
-    End Function
-
-    Public Function ToFeet() As Distance
-        Return ToUnits(DistanceUnit.Feet)
-    End Function
-
-    Public Function ToInches() As Distance
-        Return ToUnits(DistanceUnit.Inches)
-    End Function
-
     ''' <summary>
     ''' Compares two distances in this instance's unit, both rounded to the given number of
     ''' decimal places.
@@ -135,10 +103,6 @@ Public Class Distance
     Public Overloads Function Equals(ByVal Distance As Distance, Optional ByVal Precision As Integer = 4) As Boolean
         If Distance Is Nothing Then Return False
         Return Math.Round(Distance.ToUnits(lUnits).Value, Precision) = Math.Round(dValue, Precision)
-    End Function
-
-    Public Overloads Function Equals(ByVal Value As Double, ByVal Units As DistanceUnit, Optional ByVal Precision As Integer = 4) As Boolean
-        Return Equals(New Distance(Value, Units), Precision)
     End Function
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
@@ -179,9 +143,7 @@ Public Class Distance
             Return lUnits
         End Get
         Set(ByVal value As DistanceUnit)
-            If lUnits = value Then Exit Property
             lUnits = value
-            RaiseEvent UnitsChanged(Me, New DistanceEventArgs(Me))
         End Set
     End Property
 
@@ -190,9 +152,7 @@ Public Class Distance
             Return dValue
         End Get
         Set(ByVal value As Double)
-            If dValue = value Then Exit Property
             dValue = value
-            RaiseEvent ValueChanged(Me, New DistanceEventArgs(Me))
         End Set
     End Property
 End Class

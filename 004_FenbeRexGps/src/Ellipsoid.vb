@@ -16,12 +16,6 @@ Public NotInheritable Class Ellipsoid
         dInverseFlattening = inverseFlattening
     End Sub
 
-    Public ReadOnly Property Name() As String
-        Get
-            Return pName
-        End Get
-    End Property
-
     Public ReadOnly Property Type() As EllipsoidType
         Get
             Return pType
@@ -61,18 +55,6 @@ Public NotInheritable Class Ellipsoid
             Return Math.Sqrt(EccentricitySquared)
         End Get
     End Property
-
-    Public Overloads Function Equals(ByVal value As Ellipsoid) As Boolean
-        Return value IsNot Nothing AndAlso value.Type = pType
-    End Function
-
-    Public Overrides Function Equals(ByVal obj As Object) As Boolean
-        Return TypeOf obj Is Ellipsoid AndAlso Equals(DirectCast(obj, Ellipsoid))
-    End Function
-
-    Public Overrides Function GetHashCode() As Integer
-        Return CInt(pType)
-    End Function
 
     Public Overrides Function ToString() As String
         Return pName

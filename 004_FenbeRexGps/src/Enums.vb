@@ -83,9 +83,6 @@ End Enum
 ''' </summary>
 Public Enum HandshakeMode
     None = 0
-    XOnXOff = 1
-    RTS = 2
-    RTSXOnXOff = 3
 End Enum
 
 ''' <summary>
@@ -93,7 +90,6 @@ End Enum
 ''' </summary>
 Friend Enum InputModes
     Text
-    Binary
 End Enum
 
 ''' <summary>
@@ -310,7 +306,6 @@ End Enum
 ''' </summary>
 <Flags()> _
 Public Enum WaypointFeatures
-    None = 0
     Symbol = 1
     Comment = 2
     DisplayMode = 4
@@ -328,25 +323,11 @@ Public Enum WaypointFeatures
 End Enum
 
 ''' <summary>
-''' The route header fields a device's route format carries.
+''' The route header fields a device's route format carries. No route format is read, so Device only ever holds None.
 ''' </summary>
 <Flags()> _
 Public Enum RouteHeaderFeatures
     None = 0
-    Symbol = 1
-    Comment = 2
-    DisplayMode = 4
-    [Class] = 8
-    SubClass = 16
-    Color = 32
-    Altitude = 64
-    Depth = 128
-    Address = 256
-    City = 512
-    State = 1024
-    Country = 2048
-    Facility = 4096
-    IntersectingRoad = 8192
 End Enum
 
 ''' <summary>
@@ -354,10 +335,7 @@ End Enum
 ''' </summary>
 Public Enum EllipsoidType
     Wgs1984
-    Grs1980
     Clarke1866
-    International1924
-    Airy1830
 End Enum
 
 ''' <summary>
@@ -367,9 +345,6 @@ End Enum
 Public Enum DatumType
     Wgs1984
     NorthAmerican1927
-    NorthAmerican1983
-    European1950
-    OrdnanceSurveyGreatBritain1936
     UserDefined
 End Enum
 
@@ -380,8 +355,6 @@ Public Enum MolodenskyTransformType
     UserDefined
     Wgs1984
     NorthAmerican1927ContinentalUS
-    European1950Mean
-    OrdnanceSurveyGreatBritain1936Mean
 End Enum
 
 ''' <summary>
@@ -411,19 +384,17 @@ Public Enum UtmZone
 End Enum
 
 ''' <summary>
-''' Latitude hemispheres. None (0) means no hemisphere was given.
+''' Latitude hemispheres.
 ''' </summary>
 Public Enum LatitudeHemisphere
-    None = 0
     North = 1
     South = 2
 End Enum
 
 ''' <summary>
-''' Longitude hemispheres. None (0) means no hemisphere was given.
+''' Longitude hemispheres.
 ''' </summary>
 Public Enum LongitudeHemisphere
-    None = 0
     East = 1
     West = 2
 End Enum
@@ -549,10 +520,7 @@ End Enum
 ''' </summary>
 Public Enum SpeedUnit
     Knots
-    StatuteMilesPerHour
     KilometersPerHour
-    KilometersPerSecond
-    FeetPerSecond
     MetersPerSecond
 End Enum
 

@@ -5,9 +5,6 @@
 Public Class GpsException
     Inherits ApplicationException
 
-    Public Sub New()
-    End Sub
-
     Public Sub New(ByVal message As String)
         MyBase.New(message)
     End Sub
@@ -63,10 +60,6 @@ Public Class ImmutableObjectException
 
     Public Sub New()
         MyBase.New("This object is immutable and cannot be changed.")
-    End Sub
-
-    Public Sub New(ByVal message As String)
-        MyBase.New(message)
     End Sub
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)

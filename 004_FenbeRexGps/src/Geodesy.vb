@@ -7,10 +7,7 @@ Public NotInheritable Class Geodesy
 
     Private Shared ReadOnly pEllipsoids() As Ellipsoid = { _
         New Ellipsoid("WGS 1984", EllipsoidType.Wgs1984, 6378137.0#, 298.257223563#), _
-        New Ellipsoid("GRS 1980", EllipsoidType.Grs1980, 6378137.0#, 298.257222101#), _
-        New Ellipsoid("Clarke 1866", EllipsoidType.Clarke1866, 6378206.4#, 294.9786982#), _
-        New Ellipsoid("International 1924", EllipsoidType.International1924, 6378388.0#, 297.0#), _
-        New Ellipsoid("Airy 1830", EllipsoidType.Airy1830, 6377563.396#, 299.3249646#)}
+        New Ellipsoid("Clarke 1866", EllipsoidType.Clarke1866, 6378206.4#, 294.9786982#)}
 
     Private Shared pDatums() As Datum
     Private Shared pTransforms() As MolodenskyTransform
@@ -30,10 +27,7 @@ Public NotInheritable Class Geodesy
         If pDatums Is Nothing Then
             pDatums = New Datum() { _
                 New Datum("World Geodetic System 1984", "WGE", DatumType.Wgs1984, EllipsoidType.Wgs1984), _
-                New Datum("North American 1927", "NAS", DatumType.NorthAmerican1927, EllipsoidType.Clarke1866), _
-                New Datum("North American 1983", "NAR", DatumType.NorthAmerican1983, EllipsoidType.Grs1980), _
-                New Datum("European 1950", "EUR", DatumType.European1950, EllipsoidType.International1924), _
-                New Datum("Ordnance Survey of Great Britain 1936", "OGB", DatumType.OrdnanceSurveyGreatBritain1936, EllipsoidType.Airy1830)}
+                New Datum("North American 1927", "NAS", DatumType.NorthAmerican1927, EllipsoidType.Clarke1866)}
         End If
         Return pDatums
     End Function
@@ -62,9 +56,7 @@ Public NotInheritable Class Geodesy
         If pTransforms Is Nothing Then
             pTransforms = New MolodenskyTransform() { _
                 New MolodenskyTransform("World Geodetic System 1984", "WGE", MolodenskyTransformType.Wgs1984, DatumType.Wgs1984, 0, 0, 0, 0, 0, 0, 0), _
-                New MolodenskyTransform("North American 1927, mean for CONUS", "NAS-C", MolodenskyTransformType.NorthAmerican1927ContinentalUS, DatumType.NorthAmerican1927, -8, 160, 176, 5, 5, 6, 405), _
-                New MolodenskyTransform("European 1950, mean", "EUR-M", MolodenskyTransformType.European1950Mean, DatumType.European1950, -87, -98, -121, 3, 8, 5, 85), _
-                New MolodenskyTransform("Ordnance Survey of Great Britain 1936, mean", "OGB-M", MolodenskyTransformType.OrdnanceSurveyGreatBritain1936Mean, DatumType.OrdnanceSurveyGreatBritain1936, 375, -111, 431, 10, 10, 15, 38)}
+                New MolodenskyTransform("North American 1927, mean for CONUS", "NAS-C", MolodenskyTransformType.NorthAmerican1927ContinentalUS, DatumType.NorthAmerican1927, -8, 160, 176, 5, 5, 6, 405)}
         End If
         For Each item As MolodenskyTransform In pTransforms
             If item.Type = molodenskyTransformType Then Return item

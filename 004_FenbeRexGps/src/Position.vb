@@ -1165,6 +1165,8 @@ Public Class Position : Implements IFormattable
     Public Overloads Function ToString(ByVal format As String, ByVal formatProvider As IFormatProvider) As String Implements IFormattable.ToString
         ' Both coordinates are formatted with InvariantCulture. Only the joining character
         ' comes from CurrentCulture, namely its number group separator.
+        ' String.Format passes Nothing for "{0}", which means the general format.
+        If format Is Nothing Then format = "g"
         Return Me.Latitude.ToString(format, CultureInfo.InvariantCulture) & CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator & Me.Longitude.ToString(format, CultureInfo.InvariantCulture)
     End Function
 

@@ -1293,7 +1293,7 @@ Public NotInheritable Class Receiver
         Case LongitudeHemisphere.East
           BearingTemp += oMagneticVariation.DecimalDegrees
         Case LongitudeHemisphere.West
-          BearingTemp -= oMagneticVariation.DecimalDegrees
+          BearingTemp -= Math.Abs(oMagneticVariation.DecimalDegrees)
       End Select
       If BearingTemp < 0 Then BearingTemp = 360 - (Math.Abs(BearingTemp) Mod 360)
       ' This has to follow the negative case. A sum of exactly -360 first becomes 360 - 0 = 360,

@@ -20,9 +20,11 @@ Public Class Waypoint
     Private pColor As String = ""
     Private pDisplayMode As String = ""
     Private pSymbol As String = ""
+    ''' <summary>The raw class byte of the Garmin record (0 is a user waypoint in most formats).</summary>
     Private pClass As Integer
     Private pSubClass() As Byte
     Private pDevice As Device
+    ''' <summary>False while the waypoint matches what the device holds.</summary>
     Private bIsDirty As Boolean
 
     Public Sub New(ByVal name As String)
@@ -162,13 +164,6 @@ Public Class Waypoint
         End Set
     End Property
 
-    ''' <summary>The raw class byte of the Garmin record (0 is a user waypoint in most formats).</summary>
-    Public ReadOnly Property [Class]() As Integer
-        Get
-            Return pClass
-        End Get
-    End Property
-
     Public Property SubClass() As Byte()
         Get
             Return pSubClass
@@ -186,13 +181,6 @@ Public Class Waypoint
         Set(ByVal value As Device)
             pDevice = value
         End Set
-    End Property
-
-    ''' <summary>False while the waypoint matches what the device holds.</summary>
-    Public ReadOnly Property IsDirty() As Boolean
-        Get
-            Return bIsDirty
-        End Get
     End Property
 
 #End Region

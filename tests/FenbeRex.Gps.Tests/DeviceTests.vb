@@ -93,7 +93,7 @@ Public Class DeviceTests
             Assert.True(SerialLine.Pump(gps, gps.NmeaInterpreter, Function() position IsNot Nothing AndAlso speed IsNot Nothing AndAlso tracked > 0))
             Assert.Equal(48.1173, position.Latitude.DecimalDegrees, 4)
             Assert.Equal(11.516667, position.Longitude.DecimalDegrees, 4)
-            Assert.Equal(22.4, speed.ToKnots().Value, 1)
+            Assert.Equal(22.4 * 1852 / 3600, speed.ToMetersPerSecond().Value, 2)
             Assert.Equal(10, tracked)
             gps.Device.Stop()
             Assert.True(disconnected)

@@ -60,7 +60,7 @@ Public Class GeodesyTests
         Assert.True(byObject.Equals(byType, 9))
         Assert.Equal(DatumType.NorthAmerican1927, Geodesy.GetDatum("nas").Type)
         ' A datum made by the caller is its own kind, not WGS 1984.
-        Assert.False(New Datum("Local", "LOC", EllipsoidType.Airy1830).Equals(Geodesy.GetDatum(DatumType.Wgs1984)))
+        Assert.False(New Datum("Local", "LOC", EllipsoidType.Clarke1866).Equals(Geodesy.GetDatum(DatumType.Wgs1984)))
         Assert.Equal(EllipsoidType.Clarke1866, Geodesy.GetMolodenskyTransform(MolodenskyTransformType.NorthAmerican1927ContinentalUS).Datum.Ellipsoid.Type)
     End Sub
 End Class

@@ -43,6 +43,10 @@ Public Class NmeaInterpreterTests
         Assert.Equal(231.8, Receiver.Bearing.DecimalDegrees, 3)
         Assert.Equal(2.4, r.MagneticVariation.DecimalDegrees, 3)
         Assert.Equal(LongitudeHemisphere.East, r.MagneticVariation.Hemisphere)
+        ' The magnetic bearing adds an easterly variation and takes a westerly one away.
+        Assert.Equal(234.2, Receiver.MagneticBearing.DecimalDegrees, 3)
+        Feed(r, "$GPRMC,083559.00,A,4717.1130,N,00833.9150,E,012.5,231.8,070324,002.4,W,A*2C" & vbCrLf)
+        Assert.Equal(229.4, Receiver.MagneticBearing.DecimalDegrees, 3)
     End Sub
 
     <Fact>
@@ -147,10 +151,16 @@ Public Class NmeaInterpreterTests
         Dim r As New Receiver()
         Dim first As String = "$PGRME,7.3,M,11.2,M,13.4,M*2E" & vbCrLf
         Dim gll As String = "$GPGLL,5130.4380,N,00007.6490,W,115923.00,A,A*72" & vbCrLf
+        ' Receiver.Parse orders the interpreters by where each finds its first sentence.
+        Assert.Equal(2, r.NmeaInterpreter.GetRecognizedPosition(System.Text.Encoding.ASCII.GetBytes(vbCrLf & gll)).Index)
         Dim consumed As Integer = Feed(r, first & gll.Substring(0, 20))
         Assert.Equal(first.Length, consumed)
         Assert.Equal(gll.Length, Feed(r, gll))
         Assert.Equal(51.5073, Receiver.Position.Latitude.DecimalDegrees, 4)
+        ' Receiver.Parse asks for partial parsing: a last sentence complete up to its checksum is taken.
+        Dim vtg As String = "$GPVTG,033.0,T,035.8,M,004.1,N,007.6,K,A*29"
+        Assert.Equal(vtg.Length, r.NmeaInterpreter.Parse(System.Text.Encoding.ASCII.GetBytes(vtg), True))
+        Assert.Equal(33.0, Receiver.Bearing.DecimalDegrees, 3)
     End Sub
 
     <Fact>

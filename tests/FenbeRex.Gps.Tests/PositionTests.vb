@@ -21,7 +21,7 @@ Public Class PositionTests
 
         ' Five hours for the leg is about 429 knots, and 429 knots takes about five hours.
         Dim speed As Speed = Lax.SpeedTo(Jfk, TimeSpan.FromHours(5))
-        Assert.InRange(speed.ToKnots().Value, 428.8 * 0.995, 428.8 * 1.005)
+        Assert.InRange(speed.ToMetersPerSecond().Value * 3600 / 1852, 428.8 * 0.995, 428.8 * 1.005)
         Assert.InRange(Lax.TimeTo(Jfk, New Speed(428.8, SpeedUnit.Knots)).TotalHours, 4.97, 5.03)
     End Sub
 
@@ -54,6 +54,7 @@ Public Class PositionTests
         Assert.Equal(39.224079, meadesRanch.Latitude.DecimalDegrees, 6)
         Assert.Equal(-98.541807, meadesRanch.Longitude.DecimalDegrees, 6)
         Assert.Equal("39°13'26.69""N,98°32'30.51""W", meadesRanch.ToString("hh°mm'ss.ss""i", Globalization.CultureInfo.InvariantCulture).Replace(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator, ","))
+        Assert.Equal(meadesRanch.ToString(), String.Format("{0}", meadesRanch))
         Assert.Throws(Of GpsException)(Function() Position.Parse("39.2N"))
     End Sub
 

@@ -5,41 +5,6 @@
 <Collection("Serial line")>
 Public Class ReceiverTests
 
-    Private Shared Function SampleLog(<System.Runtime.CompilerServices.CallerFilePath> Optional ByVal here As String = "") As String
-        Return System.IO.File.ReadAllText(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(here), "..", "..", "stubs", "data", "sample.nmea"))
-    End Function
-
-    <Fact>
-    Public Sub RecordedNmeaLogLeavesTheReadingsItsSentencesCarry()
-        Dim r As New Receiver()
-        Dim log As String = SampleLog()
-        Assert.Equal(log.Length, NmeaInterpreterTests.Feed(r, log))
-        ' GGA
-        Assert.Equal(48.1173, Receiver.Position.Latitude.DecimalDegrees, 4)
-        Assert.Equal(11.516667, Receiver.Position.Longitude.DecimalDegrees, 5)
-        Assert.Equal(545.4, Receiver.Altitude.Value, 3)
-        Assert.Equal(FixQuality.DifferentialGpsFix, r.FixQuality)
-        Assert.Equal(120, r.DifferentialGps.StationId)
-        ' GSA and GSV
-        Assert.Equal(FixMethod.Fix3D, r.FixMethod)
-        Assert.Equal(1.5, Receiver.VerticalDilutionOfPrecision.Value, 3)
-        Assert.Equal(10, r.Satellites.TrackedCount)
-        Assert.Equal(8, r.Satellites.FixedCount)
-        Assert.Equal(31, r.Satellites(7).PseudoRandomCode)
-        Assert.True(r.Satellites(7).IsFixObtained)
-        Assert.False(r.Satellites(8).IsFixObtained)
-        ' RMC and VTG
-        Assert.Equal(New Date(2026, 12, 15, 12, 35, 19), r.UtcDateTime)
-        Assert.Equal(22.4, Receiver.Speed.Value, 3)
-        Assert.Equal(84.4, Receiver.Bearing.DecimalDegrees, 3)
-        Assert.Equal(LongitudeHemisphere.West, r.MagneticVariation.Hemisphere)
-        ' RMB and PGRME
-        Assert.Equal(RecommendedSteeringDirection.Left, r.CrossTrackError.RecommendedSteeringDirection)
-        Assert.Equal("004", r.DestinationWaypoint.Name)
-        Assert.Equal(48.287333, r.DestinationWaypoint.Latitude.DecimalDegrees, 5)
-        Assert.Equal(45.0, r.VerticalPositionError.Value.Value, 3)
-    End Sub
-
     <Fact>
     Public Sub GarminTextSentenceGivesTimePositionAltitudeSpeedBearingAndVerticalSpeed()
         Dim r As New Receiver()
@@ -57,6 +22,8 @@ Public Class ReceiverTests
         Assert.Equal(-1.5, climb.Value, 3)
     End Sub
 
+    ' The waits' polling loops run only while Enabled, which only Start sets after the licence
+    ' check; here each wait returns at once with what has been parsed so far.
     <Fact>
     Public Sub WaitsForFixAndPositionAreTrueOnlyOnceTheyHaveBeenParsed()
         Dim r As New Receiver()

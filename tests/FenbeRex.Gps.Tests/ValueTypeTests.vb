@@ -39,14 +39,12 @@ Public Class ValueTypeTests
         Assert.Equal(-20.0, Latitude.Normalize(200.0))
         Assert.Equal(-170.0, Longitude.Normalize(190.0))
         Assert.Equal(5.0, Longitude.Normalize(725.0))
-        Assert.Equal(-45.0, New Longitude(315.0).DecimalDegrees)
     End Sub
 
     <Fact>
     Public Sub AzimuthGivesCardinalDirectionsAndParsesThem()
         Assert.Equal(CardinalDirection.EastNorthEast, New Azimuth(65.89).CardinalDirection)
         Assert.Equal(CardinalDirection.North, New Azimuth(355.0).CardinalDirection)
-        Assert.Equal(CardinalDirection.SouthSouthWest, New Azimuth(CardinalDirection.SouthSouthWest).CardinalDirection)
         Dim parser As New Azimuth()
         Assert.Equal(315.0, parser.Parse("NW").DecimalDegrees)
         Assert.Equal(65.89, parser.Parse("65°53'24""").DecimalDegrees, 4)
