@@ -148,7 +148,7 @@ Public NotInheritable Class Azimuth
                     End If
                 Else
                     ' Format for string = "ddmmssia" (ie. "0351823N")
-                    If .Length = 8 Then
+                    If .Length = 8 And .IndexOf(".") = -1 Then
                         ' Fixed layout of 3 degree, 2 minute and 2 second digits plus a
                         ' letter. For example, "0351823N" gives 35, 18 and 23.
                         degrees = .Substring(0, 3)
@@ -223,13 +223,10 @@ Public NotInheritable Class Azimuth
     End Property
 
     ''' <summary>
-    ''' Truncates toward zero by cutting the text at the first ".", so 12.9 gives 12 and -12.9
-    ''' gives -12.
+    ''' Truncates toward zero, so 12.9 gives 12 and -12.9 gives -12.
     ''' </summary>
     Private Function IntegerPortion(ByVal value As Double) As Integer
-        Dim str As String = value.ToString
-        If str.IndexOf(".") > -1 Then str = str.Substring(0, str.IndexOf("."))
-        Return Convert.ToInt32(str)
+        Return Convert.ToInt32(System.Math.Truncate(value))
     End Function
     ''' <summary>
     ''' Works on the magnitude only, so Hours is never negative after DecimalDegrees is set. For
@@ -312,38 +309,38 @@ Public NotInheritable Class Azimuth
     ''' </summary>
     Public Function ToCardinalDirection() As CardinalDirection
         Try
-            If (DecimalDegrees >= 337.5 And DecimalDegrees < 360) _
+            If (DecimalDegrees >= 348.75 And DecimalDegrees < 360) _
                     Or (DecimalDegrees >= 0 And DecimalDegrees <= 11.25) Then
                 Return CardinalDirection.North
-            ElseIf DecimalDegrees >= 11.25 And DecimalDegrees < 22.5 Then
+            ElseIf DecimalDegrees >= 11.25 And DecimalDegrees < 33.75 Then
                 Return CardinalDirection.NorthNorthEast
-            ElseIf DecimalDegrees >= 22.5 And DecimalDegrees < 56.25 Then
+            ElseIf DecimalDegrees >= 33.75 And DecimalDegrees < 56.25 Then
                 Return CardinalDirection.NorthEast
-            ElseIf DecimalDegrees >= 56.25 And DecimalDegrees < 67.5 Then
+            ElseIf DecimalDegrees >= 56.25 And DecimalDegrees < 78.75 Then
                 Return CardinalDirection.EastNorthEast
-            ElseIf DecimalDegrees >= 67.5 And DecimalDegrees < 101.25 Then
+            ElseIf DecimalDegrees >= 78.75 And DecimalDegrees < 101.25 Then
                 Return CardinalDirection.East
-            ElseIf DecimalDegrees >= 101.25 And DecimalDegrees < 112.5 Then
+            ElseIf DecimalDegrees >= 101.25 And DecimalDegrees < 123.75 Then
                 Return CardinalDirection.EastSouthEast
-            ElseIf DecimalDegrees >= 112.5 And DecimalDegrees < 146.25 Then
+            ElseIf DecimalDegrees >= 123.75 And DecimalDegrees < 146.25 Then
                 Return CardinalDirection.SouthEast
-            ElseIf DecimalDegrees >= 146.25 And DecimalDegrees < 157.5 Then
+            ElseIf DecimalDegrees >= 146.25 And DecimalDegrees < 168.75 Then
                 Return CardinalDirection.SouthSouthEast
-            ElseIf DecimalDegrees >= 157.5 And DecimalDegrees < 191.25 Then
+            ElseIf DecimalDegrees >= 168.75 And DecimalDegrees < 191.25 Then
                 Return CardinalDirection.South
-            ElseIf DecimalDegrees >= 191.25 And DecimalDegrees < 202.5 Then
+            ElseIf DecimalDegrees >= 191.25 And DecimalDegrees < 213.75 Then
                 Return CardinalDirection.SouthSouthWest
-            ElseIf DecimalDegrees >= 202.5 And DecimalDegrees < 236.25 Then
+            ElseIf DecimalDegrees >= 213.75 And DecimalDegrees < 236.25 Then
                 Return CardinalDirection.SouthWest
-            ElseIf DecimalDegrees >= 236.25 And DecimalDegrees < 247.5 Then
+            ElseIf DecimalDegrees >= 236.25 And DecimalDegrees < 258.75 Then
                 Return CardinalDirection.WestSouthWest
-            ElseIf DecimalDegrees >= 247.5 And DecimalDegrees < 281.25 Then
+            ElseIf DecimalDegrees >= 258.75 And DecimalDegrees < 281.25 Then
                 Return CardinalDirection.West
-            ElseIf DecimalDegrees >= 281.25 And DecimalDegrees < 292.5 Then
+            ElseIf DecimalDegrees >= 281.25 And DecimalDegrees < 303.75 Then
                 Return CardinalDirection.WestNorthWest
-            ElseIf DecimalDegrees >= 292.5 And DecimalDegrees < 326.25 Then
+            ElseIf DecimalDegrees >= 303.75 And DecimalDegrees < 326.25 Then
                 Return CardinalDirection.NorthWest
-            ElseIf DecimalDegrees >= 326.25 And DecimalDegrees < 337.5 Then
+            ElseIf DecimalDegrees >= 326.25 And DecimalDegrees < 348.75 Then
                 Return CardinalDirection.NorthNorthWest
             End If
         Catch ex As Exception

@@ -132,7 +132,7 @@ Public NotInheritable Class Degree
                     End If
                 Else
                     ' Format for string = "ddmmssia" (ie. "0351823N")
-                    If .Length = 8 Then
+                    If .Length = 8 And .IndexOf(".") = -1 Then
                         degrees = .Substring(0, 3)
                         minutes = .Substring(3, 2)
                         seconds = .Substring(5, 2)
@@ -203,20 +203,19 @@ Public NotInheritable Class Degree
         Return Me.DecimalDegrees * System.Math.PI / 180
     End Function
     Private Function IntegerPortion(ByVal value As Double) As Integer
-        Dim str As String = value.ToString
-        If str.IndexOf(".") > -1 Then str = str.Substring(0, str.IndexOf("."))
-        Return Convert.ToInt32(str)
+        Return Convert.ToInt32(System.Math.Truncate(value))
     End Function
     ''' <summary>
     ''' Magnitudes come from the absolute value, so the sign is restored from the indicator
-    ''' afterwards. For example, -33.75 with South gives -33 hours and 45 minutes.
+    ''' afterwards. For example, -33.75 with South gives -33 hours and 45 minutes. The split
+    ''' works on whole seconds rounded to a millionth, so 40°25'00" stays 25 minutes, not 24
+    ''' minutes and 60 seconds.
     ''' </summary>
     Private Sub SetSexagesimal()
-        lHours = IntegerPortion(System.Math.Abs(dDecimalDegrees))
-        Dim decMinutes As Double = (System.Math.Abs(dDecimalDegrees) - lHours) * 60
-        lMinutes = IntegerPortion(decMinutes)
-        Dim decSeconds As Double = (decMinutes - lMinutes) * 60
-        dSeconds = decSeconds
+        Dim totalSeconds As Double = System.Math.Round(System.Math.Abs(dDecimalDegrees) * 3600, 6)
+        lHours = IntegerPortion(totalSeconds / 3600)
+        lMinutes = IntegerPortion(totalSeconds / 60) Mod 60
+        dSeconds = totalSeconds Mod 60
 
         If Me.Indicator = DegreeIndicator.West _
                 Or Me.Indicator = DegreeIndicator.South Then
@@ -224,9 +223,9 @@ Public NotInheritable Class Degree
         End If
     End Sub
     Private Sub SetDecimalDegrees()
-        ' The sign of the total follows Hours alone, and Minutes and Seconds are always
-        ' treated as magnitudes.
-        If Hours < 0 Then
+        ' The total is negative for negative Hours or a South or West indicator (so 0°13'S is
+        ' below zero too), and Minutes and Seconds are always treated as magnitudes.
+        If Hours < 0 Or lIndicator = DegreeIndicator.South Or lIndicator = DegreeIndicator.West Then
             dDecimalDegrees = -(System.Math.Abs(Hours) + (Minutes / 60) + (Seconds / 3600))
         Else
             dDecimalDegrees = System.Math.Abs(Hours) + (Minutes / 60) + (Seconds / 3600)

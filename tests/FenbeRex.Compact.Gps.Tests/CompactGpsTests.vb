@@ -7,7 +7,16 @@ Public Class CompactGpsTests
         Dim az As Azimuth = Azimuth.Parse("30°6'N")
         Assert.Equal(30.1, az.DecimalDegrees, 6)
         Assert.Equal("030.1°", az.ToString())
-        Assert.Equal(CardinalDirection.NorthEast, az.ToCardinalDirection())
+        Assert.Equal(CardinalDirection.NorthNorthEast, az.ToCardinalDirection())
+    End Sub
+
+    ' The 16-point compass: point i is centred on i × 22.5° and covers 11.25° either side.
+    <Fact>
+    Public Sub AzimuthCompassPointsAreCentredOnTheirDirections()
+        For Each bearing As Double In New Double() {0, 22.5, 30.1, 45, 67.5, 100, 200, 250, 337.5, 350}
+            Dim expected As CardinalDirection = CType(CInt(Math.Floor((bearing + 11.25) / 22.5)) Mod 16, CardinalDirection)
+            Assert.Equal(expected, New Azimuth(bearing).ToCardinalDirection())
+        Next
     End Sub
 
     <Fact>
@@ -16,6 +25,23 @@ Public Class CompactGpsTests
         Assert.Equal(-33.865, lat.DecimalDegrees, 6)
         Assert.Equal("033°51'54.000""S", lat.ToString())
         Assert.Equal(-33.865 * Math.PI / 180, lat.ToRadians(), 9)
+    End Sub
+
+    <Fact>
+    Public Sub DegreeParsesDecimalZeroDegreeAndFixedLayoutText()
+        Assert.Equal(35.6762, Degree.Parse("35.6762N").DecimalDegrees, 9)
+        Assert.Equal(35 + 18 / 60 + 23 / 3600, Degree.Parse("0351823N").DecimalDegrees, 9)
+        Dim south As Degree = Degree.Parse("0°13'23""S")
+        Assert.Equal(-(13 / 60 + 23 / 3600), south.DecimalDegrees, 9)
+        Assert.Equal(-(13 / 60 + 23 / 3600) * Math.PI / 180, south.ToRadians(), 9)
+        Assert.Equal(0.00001, Degree.Parse("0.000010N").DecimalDegrees, 12)
+    End Sub
+
+    ' 10.000001° is 10° 0' 0.0036"; 40°25'00" must not come back as 24' 60".
+    <Fact>
+    Public Sub DegreeFormatsSmallFractionsAndWholeMinutes()
+        Assert.Equal("010°00'00.004""N", New Degree(10.000001, DegreeIndicator.North).ToString())
+        Assert.Equal("040°25'00.000""N", New Degree(Degree.Parse("40°25'00""N").DecimalDegrees, DegreeIndicator.North).ToString())
     End Sub
 
     <Fact>

@@ -9,9 +9,26 @@ Public Class FenbeRexTests
         Assert.Equal("33°51'54""S", lat.ToSexagesimal())
     End Sub
 
+    ' The 16-point compass: point i is centred on i × 22.5° and covers 11.25° either side.
     <Fact>
-    Public Sub AzimuthNamesItsCardinalDirection()
-        Assert.Equal(CardinalDirection.SouthSouthWest, New Azimuth(200).ToCardinalDirection())
+    Public Sub AzimuthCompassPointsAreCentredOnTheirDirections()
+        For Each bearing As Double In New Double() {0, 22.5, 30.1, 45, 67.5, 100, 200, 250, 337.5, 350}
+            Dim expected As CardinalDirection = CType(CInt(Math.Floor((bearing + 11.25) / 22.5)) Mod 16, CardinalDirection)
+            Assert.Equal(expected, New Azimuth(bearing).ToCardinalDirection())
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DegreeParsesDecimalAndZeroDegreeText()
+        Assert.Equal(35.6762, New Degree("35.6762N").DecimalDegrees, 9)
+        Assert.Equal(-0.1278, New Degree("0.1278W").DecimalDegrees, 9)
+        Assert.Equal(-(13 / 60 + 23 / 3600), New Degree("0°13'23""S").DecimalDegrees, 9)
+    End Sub
+
+    <Fact>
+    Public Sub DegreeFormatsDecimalDegreesAndWholeMinutes()
+        Assert.Equal((33.8586).ToString() & "°S", New Degree("33.8586S").ToDecimalDegrees())
+        Assert.Equal("40°25'0""N", New Degree("40°25'00""N").ToSexagesimal())
     End Sub
 
     ' Nashville (BNA) to Los Angeles (LAX): the published great-circle figure is 2887.26 km on a
@@ -23,6 +40,14 @@ Public Class FenbeRexTests
         Dim lax As New Position("33.94N", "118.40W")
         Assert.Equal(2886.44, bna.DistanceTo(lax).ToKilometers().Value, 0.5)
         Assert.Equal(274.59, bna.InitialBearingTo(lax).DecimalDegrees, 0.01)
+    End Sub
+
+    <Fact>
+    Public Sub PositionEqualsTextToTheGivenPrecision()
+        Dim sydney As New Position("33.8688S", "151.2093E")
+        Assert.True(sydney.Equals("-33.8688", "151.2093", 2))
+        Assert.True(sydney.Equals("-33.87", "151.21", 2))
+        Assert.False(sydney.Equals("-33.87", "151.21", 4))
     End Sub
 
     <Fact>

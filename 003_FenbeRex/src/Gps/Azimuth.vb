@@ -183,37 +183,37 @@ Namespace FenbeRex.GPS
                 ' Branches are tested in order and the first match wins, so exactly 11.25 returns
                 ' North. A value below 0 or of 360 and above matches none, and the function then
                 ' returns 0, which is North.
-                If (Me.DecimalDegrees >= 337.5 And Me.DecimalDegrees < 360) Or (Me.DecimalDegrees >= 0 And Me.DecimalDegrees <= 11.25) Then
+                If (Me.DecimalDegrees >= 348.75 And Me.DecimalDegrees < 360) Or (Me.DecimalDegrees >= 0 And Me.DecimalDegrees <= 11.25) Then
                     Return CardinalDirection.North
-                ElseIf Me.DecimalDegrees >= 11.25 And Me.DecimalDegrees < 22.5 Then
+                ElseIf Me.DecimalDegrees >= 11.25 And Me.DecimalDegrees < 33.75 Then
                     Return CardinalDirection.NorthNorthEast
-                ElseIf Me.DecimalDegrees >= 22.5 And Me.DecimalDegrees < 56.25 Then
+                ElseIf Me.DecimalDegrees >= 33.75 And Me.DecimalDegrees < 56.25 Then
                     Return CardinalDirection.NorthEast
-                ElseIf Me.DecimalDegrees >= 56.25 And Me.DecimalDegrees < 67.5 Then
+                ElseIf Me.DecimalDegrees >= 56.25 And Me.DecimalDegrees < 78.75 Then
                     Return CardinalDirection.EastNorthEast
-                ElseIf Me.DecimalDegrees >= 67.5 And Me.DecimalDegrees < 101.25 Then
+                ElseIf Me.DecimalDegrees >= 78.75 And Me.DecimalDegrees < 101.25 Then
                     Return CardinalDirection.East
-                ElseIf Me.DecimalDegrees >= 101.25 And Me.DecimalDegrees < 112.5 Then
+                ElseIf Me.DecimalDegrees >= 101.25 And Me.DecimalDegrees < 123.75 Then
                     Return CardinalDirection.EastSouthEast
-                ElseIf Me.DecimalDegrees >= 112.5 And Me.DecimalDegrees < 146.25 Then
+                ElseIf Me.DecimalDegrees >= 123.75 And Me.DecimalDegrees < 146.25 Then
                     Return CardinalDirection.SouthEast
-                ElseIf Me.DecimalDegrees >= 146.25 And Me.DecimalDegrees < 157.5 Then
+                ElseIf Me.DecimalDegrees >= 146.25 And Me.DecimalDegrees < 168.75 Then
                     Return CardinalDirection.SouthSouthEast
-                ElseIf Me.DecimalDegrees >= 157.5 And Me.DecimalDegrees < 191.25 Then
+                ElseIf Me.DecimalDegrees >= 168.75 And Me.DecimalDegrees < 191.25 Then
                     Return CardinalDirection.South
-                ElseIf Me.DecimalDegrees >= 191.25 And Me.DecimalDegrees < 202.5 Then
+                ElseIf Me.DecimalDegrees >= 191.25 And Me.DecimalDegrees < 213.75 Then
                     Return CardinalDirection.SouthSouthWest
-                ElseIf Me.DecimalDegrees >= 202.5 And Me.DecimalDegrees < 236.25 Then
+                ElseIf Me.DecimalDegrees >= 213.75 And Me.DecimalDegrees < 236.25 Then
                     Return CardinalDirection.SouthWest
-                ElseIf Me.DecimalDegrees >= 236.25 And Me.DecimalDegrees < 247.5 Then
+                ElseIf Me.DecimalDegrees >= 236.25 And Me.DecimalDegrees < 258.75 Then
                     Return CardinalDirection.WestSouthWest
-                ElseIf Me.DecimalDegrees >= 247.5 And Me.DecimalDegrees < 281.25 Then
+                ElseIf Me.DecimalDegrees >= 258.75 And Me.DecimalDegrees < 281.25 Then
                     Return CardinalDirection.West
-                ElseIf Me.DecimalDegrees >= 281.25 And Me.DecimalDegrees < 292.5 Then
+                ElseIf Me.DecimalDegrees >= 281.25 And Me.DecimalDegrees < 303.75 Then
                     Return CardinalDirection.WestNorthWest
-                ElseIf Me.DecimalDegrees >= 292.5 And Me.DecimalDegrees < 326.25 Then
+                ElseIf Me.DecimalDegrees >= 303.75 And Me.DecimalDegrees < 326.25 Then
                     Return CardinalDirection.NorthWest
-                ElseIf Me.DecimalDegrees >= 326.25 And Me.DecimalDegrees < 337.5 Then
+                ElseIf Me.DecimalDegrees >= 326.25 And Me.DecimalDegrees < 348.75 Then
                     Return CardinalDirection.NorthNorthWest
                 End If
             Catch ex As Exception
@@ -456,7 +456,7 @@ Namespace FenbeRex.GPS
             Set(value As DegreeIndicator)
                 Me.lIndicator = value
                 ' Writing Hours calls SetDecimalDegrees, so DecimalDegrees takes the new sign too:
-                ' 33.5 with South becomes -33.5. Hours of 0 carry no sign, so 0.5 South stays 0.5.
+                ' 33.5 with South becomes -33.5, and 0.5 with South becomes -0.5.
                 Select Case value
                     Case DegreeIndicator.South, DegreeIndicator.West
                         Me.Hours = -Math.Abs(Me.Hours)
@@ -556,12 +556,12 @@ Namespace FenbeRex.GPS
                         oDegree.DecimalDegrees = CDbl(strHours)
                     End If
 
-                ElseIf sMeasurement.Length = 8 Then
+                ElseIf sMeasurement.Length = 8 And sMeasurement.IndexOf(".") = -1 Then
                     ' Format: 1122247N
                     Dim strHours As String = sMeasurement.Substring(0, 3)
-                    ' The length test runs before the decimal-point test, so any 8-character text
-                    ' without ° is read as fixed fields. These are three digits of hours, two of
-                    ' minutes, two of seconds, then the indicator: 1122247N gives 112°22'47"N.
+                    ' An 8-character text without ° or a decimal point is read as fixed fields.
+                    ' These are three digits of hours, two of minutes, two of seconds, then the
+                    ' indicator: 1122247N gives 112°22'47"N.
                     Dim strMinutes As String = sMeasurement.Substring(3, 2)
                     Dim strSeconds As String = sMeasurement.Substring(5, 2)
                     ' The indicator is taken from position 7 here, even if the search above found
@@ -638,13 +638,13 @@ Namespace FenbeRex.GPS
         Public Function ToDecimalDegrees() As String Implements _Degree.ToDecimalDegrees
             Select Case Me.Indicator
                 Case DegreeIndicator.North
-                    Return Math.Round(Me.DecimalDegrees, 4) & "°N"
+                    Return Math.Round(Math.Abs(Me.DecimalDegrees), 4) & "°N"
                 Case DegreeIndicator.South
-                    Return Math.Round(Me.DecimalDegrees, 4) & "°S"
+                    Return Math.Round(Math.Abs(Me.DecimalDegrees), 4) & "°S"
                 Case DegreeIndicator.East
-                    Return Math.Round(Me.DecimalDegrees, 4) & "°E"
+                    Return Math.Round(Math.Abs(Me.DecimalDegrees), 4) & "°E"
                 Case DegreeIndicator.West
-                    Return Math.Round(Me.DecimalDegrees, 4) & "°W"
+                    Return Math.Round(Math.Abs(Me.DecimalDegrees), 4) & "°W"
             End Select
         End Function
 
@@ -694,16 +694,17 @@ Namespace FenbeRex.GPS
 
         Private Sub SetSexagesimal()
             ' Hours are cut toward zero and the rest is counted as a magnitude, so -33.5 gives
-            ' hours -33 and minutes 30, as the Indicator setter and SetDecimalDegrees expect.
-            lHours = Math.Truncate(dDecimalDegrees)
-            Dim min As Double = Math.Abs(dDecimalDegrees - lHours) * 60
-            lMinutes = Math.Floor(min)
-            Dim sec As Double = (min - lMinutes) * 60
-            dSeconds = sec
+            ' hours -33 and minutes 30, as the Indicator setter and SetDecimalDegrees expect. The
+            ' split works on whole seconds rounded to a millionth, so 40°25'00" stays 25 minutes.
+            Dim sec As Double = Math.Round(Math.Abs(dDecimalDegrees) * 3600, 6)
+            lHours = Math.Sign(dDecimalDegrees) * Math.Floor(sec / 3600)
+            lMinutes = Math.Floor(sec / 60) Mod 60
+            dSeconds = sec Mod 60
         End Sub
 
         Private Sub SetDecimalDegrees()
-            If Me.Hours < 0 Then
+            ' South and West count as negative also at 0 whole degrees.
+            If Me.Hours < 0 Or Me.Indicator = DegreeIndicator.South Or Me.Indicator = DegreeIndicator.West Then
                 dDecimalDegrees = -(Math.Abs(Me.Hours) + (Me.Minutes / 60) + (Me.Seconds / 3600))
             Else
                 dDecimalDegrees = Me.Hours + (Me.Minutes / 60) + (Me.Seconds / 3600)

@@ -97,7 +97,7 @@ Namespace FenbeRex.GPS
         Public Overloads Function Equals(ByVal Latitude As String, ByVal Longitude As String, Optional ByVal Precision As Integer = 4) As Boolean Implements _Position.Equals
             ' Each string is converted with CDbl in the current culture. Text that is not numeric
             ' throws from CDbl here.
-            Return Me.Latitude.Equals(New Degree(CDbl(Latitude), Precision), 4) And Me.Longitude.Equals(New Degree(CDbl(Longitude), Precision), 4)
+            Return Me.Latitude.Equals(CDbl(Latitude), Precision) And Me.Longitude.Equals(CDbl(Longitude), Precision)
         End Function
 
         Public Overloads Function Equals(ByVal Latitude As Degree, ByVal Longitude As Degree, Optional ByVal Precision As Integer = 4) As Boolean
