@@ -3,7 +3,8 @@
 ''' and seconds. Azimuth, Latitude and Longitude inherit it.
 ''' </summary>
 ''' <remarks>The sexagesimal parts carry the sign of the value: -20.5 is -20 hours and -30
-''' minutes. Setting one part keeps the others and sums them as signed numbers.</remarks>
+''' minutes. Setting minutes or seconds keeps the other parts and continues the magnitude in
+''' the direction of the degrees' sign: -33 hours, then 51 minutes and 54 seconds, is -33.865.</remarks>
 <Serializable()> _
 Public Class Angle
 
@@ -78,7 +79,7 @@ Public Class Angle
             Return CInt(Math.Truncate(Math.Round((dDecimalDegrees - Math.Truncate(dDecimalDegrees)) * 60.0#, 9)))
         End Get
         Set(ByVal value As Integer)
-            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + value / 60.0# + Seconds / 3600.0#
+            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + If(dDecimalDegrees < 0, -1, 1) * (value / 60.0# + Math.Abs(Seconds) / 3600.0#)
         End Set
     End Property
 
@@ -90,7 +91,7 @@ Public Class Angle
             Return Math.Round((dDecimalDegrees - Math.Truncate(dDecimalDegrees)) * 3600.0# - Minutes * 60.0#, 9)
         End Get
         Set(ByVal value As Double)
-            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + Minutes / 60.0# + value / 3600.0#
+            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + If(dDecimalDegrees < 0, -1, 1) * (Math.Abs(Minutes) / 60.0# + value / 3600.0#)
         End Set
     End Property
 
@@ -102,7 +103,7 @@ Public Class Angle
             Return Math.Round((dDecimalDegrees - Math.Truncate(dDecimalDegrees)) * 60.0#, 9)
         End Get
         Set(ByVal value As Double)
-            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + value / 60.0#
+            Me.DecimalDegrees = Math.Truncate(dDecimalDegrees) + If(dDecimalDegrees < 0, -1, 1) * value / 60.0#
         End Set
     End Property
 

@@ -63,10 +63,9 @@ Public NotInheritable Class DilutionOfPrecision
 #Region "Setters"
 
     Friend Sub SetValue(ByVal Value As Double)
-        ' This check resets the stored value, not the argument, to 50 when it lies outside the
-        ' range above 0 up to 50. The argument is then stored as given.
-        If pValue <= 0 Or pValue > 50 Then
-            pValue = 50
+        ' A reading outside the range above 0 up to 50 is taken as 50, "unknown".
+        If Value <= 0 Or Value > 50 Then
+            Value = 50
         End If
         If pValue = Value Then
             Return
@@ -214,10 +213,10 @@ Public NotInheritable Class DilutionOfPrecision
     ''' instance of the DilutionOfPrecision class.</value>
     Public ReadOnly Property Rating() As DilutionOfPrecisionRating
         Get
-            ' Only exactly 1 is Ideal. Values below 1, such as 0.8, fall through to Excellent.
-            ' The bands are: up to 3 Excellent, above 3 to 6 Good, above 6 to 8 Moderate,
-            ' above 8 to 20 Fair, and above 20 Poor. NaN fails every test and rates as Poor.
-            If Me.Value = 1 Then
+            ' The bands are: up to 1 Ideal, above 1 to 3 Excellent, above 3 to 6 Good, above 6
+            ' to 8 Moderate, above 8 to 20 Fair, and above 20 Poor. NaN fails every test and
+            ' rates as Poor.
+            If Me.Value <= 1 Then
                 Return DilutionOfPrecisionRating.Ideal
             ElseIf Me.Value <= 3 Then
                 Return DilutionOfPrecisionRating.Excellent

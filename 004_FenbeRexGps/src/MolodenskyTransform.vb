@@ -6,6 +6,8 @@ Public Class MolodenskyTransform : Implements IComparable
 
     Private pType As MolodenskyTransformType
     Private pDatum As DatumType
+    ''' <summary>The Datum given to a constructor; a user-defined one is not in Geodesy.</summary>
+    Private pGivenDatum As Datum
     Private pCode As String
     Private pName As String
     Private pDX As Integer
@@ -42,14 +44,15 @@ Public Class MolodenskyTransform : Implements IComparable
     End Function
 
     Sub New(ByVal name As String, ByVal code As String, ByVal molodenskyTransformType As MolodenskyTransformType, ByVal datum As Datum, ByVal dx As Integer, ByVal dy As Integer, ByVal dz As Integer, ByVal ex As Integer, ByVal ey As Integer, ByVal ez As Integer, ByVal satelliteStationCount As Integer)
-        ' Only the datum's Type is kept; the Datum property looks it up again through
-        ' Geodesy.GetDatum on every read.
+        ' The given Datum is kept, so a user-defined one (which Geodesy does not hold) serves.
         Me.New(name, code, molodenskyTransformType, datum.Type, dx, dy, dz, ex, ey, ez, satelliteStationCount)
+        Me.pGivenDatum = datum
     End Sub
 
     Sub New(ByVal name As String, ByVal code As String, ByVal datum As Datum, ByVal dx As Integer, ByVal dy As Integer, ByVal dz As Integer, ByVal ex As Integer, ByVal ey As Integer, ByVal ez As Integer, ByVal satelliteStationCount As Integer)
         ' When no type is given, the transform is recorded as UserDefined.
         Me.New(name, code, MolodenskyTransformType.UserDefined, datum.Type, dx, dy, dz, ex, ey, ez, satelliteStationCount)
+        Me.pGivenDatum = datum
     End Sub
 
     Sub New(ByVal name As String, ByVal code As String, ByVal datumType As DatumType, ByVal dx As Integer, ByVal dy As Integer, ByVal dz As Integer, ByVal ex As Integer, ByVal ey As Integer, ByVal ez As Integer, ByVal satelliteStationCount As Integer)
@@ -79,6 +82,7 @@ Public Class MolodenskyTransform : Implements IComparable
     End Property
     Public ReadOnly Property Datum() As Datum
         Get
+            If pGivenDatum IsNot Nothing Then Return pGivenDatum
             Return Geodesy.GetDatum(pDatum)
         End Get
     End Property

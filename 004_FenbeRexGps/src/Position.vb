@@ -551,10 +551,11 @@ Public Class Position : Implements IFormattable
 
 
         'Angles between the given bearings and the great circle through both points.
-        alpha1 = (bearing13 - alpha12 + Math.PI) Mod (2 * Math.PI) - Math.PI
-        ' VB Mod on Double keeps the sign of the dividend. The ±π shifts bring the angle
-        ' between each given bearing and the great circle to around zero before the sine test.
-        alpha2 = (alpha21 - bearing23 + Math.PI) Mod (2 * Math.PI) - Math.PI
+        alpha1 = ((bearing13 - alpha12 + Math.PI) Mod (2 * Math.PI) + 2 * Math.PI) Mod (2 * Math.PI) - Math.PI
+        ' VB Mod on Double keeps the sign of the dividend, so a whole turn is added before the
+        ' second Mod. The ±π shifts bring the angle between each given bearing and the great
+        ' circle into -π..π before the sine test.
+        alpha2 = ((alpha21 - bearing23 + Math.PI) Mod (2 * Math.PI) + 2 * Math.PI) Mod (2 * Math.PI) - Math.PI
         ' The threshold is Sqrt(1e-15), about 3.2e-8. A negative product means the two
         ' bearings turn to opposite sides of the great circle through both points. A product
         ' near zero means a path runs along that circle. In both cases no single meeting point

@@ -758,16 +758,11 @@ Public Class UtmPosition
       Dim Easting As New Distance(0, DistanceUnit.Meters)
       Dim Northing As New Distance(0, DistanceUnit.Meters)
       ' Commas become spaces, so they act as word separators. Double spaces are collapsed once
-      ' before the split below.
-      value = value.ToUpper(CultureInfo.InvariantCulture).Replace(",", " ").Replace("M", "").Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim
-      'remove any white spaces between the letters and numbers as this will allow us to parse with spaces by groups (i.e. 21 H,129323, 234323)
-      value = value.Replace("A ", "A").Replace("B ", "B").Replace("C ", "C").Replace("D ", "D")
-      value = value.Replace("E ", "E").Replace("F ", "F").Replace("G ", "G").Replace("H ", "H")
-      value = value.Replace("I ", "I").Replace("J ", "J").Replace("K ", "K").Replace("L ", "L")
-      value = value.Replace("M ", "M").Replace("N ", "N").Replace("O ", "O").Replace("P ", "P")
-      value = value.Replace("Q ", "Q").Replace("R ", "R").Replace("S ", "S").Replace("T ", "T")
-      value = value.Replace("U ", "U").Replace("V ", "V").Replace("W ", "W").Replace("X ", "X")
-      value = value.Replace("Y ", "Y").Replace("Z ", "Z")
+      ' before the split below. A metre "M" is dropped from the coordinates below, because M is
+      ' also a zone letter.
+      value = value.ToUpper(CultureInfo.InvariantCulture).Replace(",", " ").Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim
+      'a letter standing alone joins the word after it (S 12 gives S12, E 521232 gives E521232); a letter ending a word (32U) stays apart
+      value = System.Text.RegularExpressions.Regex.Replace(value, "(^| )([A-Z]) ", "$1$2")
       'should be down to the zone letter, zone number and actual sexagesimal pieces
       Dim DistanceArray() As String = value.Split(" "c)
       'leave us with an array
@@ -820,7 +815,7 @@ Public Class UtmPosition
             ' The tags are stripped before CDbl, which reads the number with the current
             ' culture's separators. This is why the remarks ask for the same decimal separator
             ' when parsing.
-            UtmPositionQualifierString = UtmPositionQualifierString.Replace("N", "").Replace("E", "")
+            UtmPositionQualifierString = UtmPositionQualifierString.Replace("N", "").Replace("E", "").Replace("M", "")
             If EastingFlag Then
               Easting = New Distance(CDbl(UtmPositionQualifierString), DistanceUnit.Meters)
               EastingAndNorthingFound = True
@@ -875,6 +870,8 @@ Public Class UtmPosition
       Dim strFindDirective As String 'found directive
       Dim strReplaceDirective As String 'the new value to be filled in
       Dim strCurrentDirective As String 'found zone directive
+      ' String.Format passes Nothing for "{0}", which means the general format.
+      If format Is Nothing Then format = "g"
       format = format.ToUpper(CultureInfo.InvariantCulture).Trim
       ' "G" expands using CurrentCulture's decimal separator, and the numbers below are also
       ' formatted with CurrentCulture, whatever formatProvider is passed.

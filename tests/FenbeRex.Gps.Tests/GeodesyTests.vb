@@ -63,4 +63,30 @@ Public Class GeodesyTests
         Assert.False(New Datum("Local", "LOC", EllipsoidType.Clarke1866).Equals(Geodesy.GetDatum(DatumType.Wgs1984)))
         Assert.Equal(EllipsoidType.Clarke1866, Geodesy.GetMolodenskyTransform(MolodenskyTransformType.NorthAmerican1927ContinentalUS).Datum.Ellipsoid.Type)
     End Sub
+
+    ' The standard Molodensky formulas (DMA TR 8350.2) for Clarke 1866 to WGS 1984 with the
+    ' shift (-8, 160, 176) put 40°N 100°W at 40.0000094676, -100.0004176089.
+    <Fact>
+    Public Sub UserDefinedDatumShiftsLikeTheBuiltInOne()
+        Dim mine As New MolodenskyTransform("My shift", "MYD", New Datum("My datum", "MYD", EllipsoidType.Clarke1866), -8, 160, 176, 0, 0, 0, 0)
+        Dim shifted As Position = New Position(40.0, -100.0).TranslateTo(mine, Geodesy.GetMolodenskyTransform(MolodenskyTransformType.Wgs1984))
+        Assert.Equal(40.0000094676, shifted.Latitude.DecimalDegrees, 9)
+        Assert.Equal(-100.0004176089, shifted.Longitude.DecimalDegrees, 9)
+    End Sub
+
+    <Fact>
+    Public Sub UtmTextParsesBackToTheSamePosition()
+        Dim north As New UtmPosition("32U", 500000.25, 5500000.5)
+        Dim back As UtmPosition = UtmPosition.Parse(north.ToString())
+        Assert.Equal("32U", back.Zone)
+        Assert.Equal(500000.25, back.Easting.ToMeters().Value, 6)
+        Assert.Equal(5500000.5, back.Northing.ToMeters().Value, 6)
+        Assert.Equal(north.ToString(), String.Format("{0}", north))
+        ' Band M lies south of the equator: 1000 km short of the false northing is about 9°S.
+        Dim south As UtmPosition = UtmPosition.Parse(New UtmPosition("33M", 500000, 9000000).ToString())
+        Assert.Equal("33M", south.Zone)
+        Assert.InRange(south.ToPosition().Latitude.DecimalDegrees, -9.1, -9.0)
+        Assert.Equal(12345.0, UtmPosition.Parse("S12 012345 054321").Easting.ToMeters().Value)
+        Assert.Equal(5500000.0, UtmPosition.Parse("32U 500000m 5500000 metres").Northing.ToMeters().Value)
+    End Sub
 End Class

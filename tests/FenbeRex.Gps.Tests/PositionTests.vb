@@ -44,6 +44,14 @@ Public Class PositionTests
         Dim fix As Position = reo.IntersectionOf(New Azimuth(51), bke, New Azimuth(137))
         Assert.Equal(43.572, fix.Latitude.DecimalDegrees, 3)
         Assert.Equal(-116.189, fix.Longitude.DecimalDegrees, 3)
+        ' The spherical fix of the vector method (n1 × n2 of the two great circles): the angles
+        ' to the great circle through both points come out negative before they are wrapped.
+        Dim first As Position = New Position(0.0, 0.0).IntersectionOf(New Azimuth(10), New Position(1.0, -2.0), New Azimuth(90))
+        Assert.Equal(0.99928, first.Latitude.DecimalDegrees, 5)
+        Assert.Equal(0.17622, first.Longitude.DecimalDegrees, 5)
+        Dim second As Position = New Position(50.0, -5.0).IntersectionOf(New Azimuth(20), New Position(51.0, -8.0), New Azimuth(100))
+        Assert.Equal(50.57928, second.Latitude.DecimalDegrees, 5)
+        Assert.Equal(-4.66771, second.Longitude.DecimalDegrees, 5)
         ' Two courses along the same great circle have no single meeting point.
         Assert.Throws(Of GpsException)(Function() reo.IntersectionOf(reo.InitialBearingTo(bke), bke, bke.InitialBearingTo(reo)))
     End Sub

@@ -16,6 +16,9 @@ Public Class ValueTypeTests
         Assert.Equal(-33.8568, New Latitude("-33.8568").DecimalDegrees, 4)
         Assert.Equal(LatitudeHemisphere.South, New Latitude("-33.8568").Hemisphere)
         Assert.Equal(151.2153, New Longitude("151 12.918 E").DecimalDegrees, 4)
+        ' A signed degree carries its sign over the minutes and seconds.
+        Assert.Equal(-(33 + 51 / 60.0 + 54 / 3600.0), Latitude.Parse("-33 51 54").DecimalDegrees, 9)
+        Assert.Equal(-(104 + 14 / 60.0 + 3.48 / 3600.0), Longitude.Parse("-104 14 3.48").DecimalDegrees, 9)
         Assert.Throws(Of ArgumentException)(Function() New Latitude("98°32'30""W"))
     End Sub
 
@@ -64,6 +67,11 @@ Public Class ValueTypeTests
     <Fact>
     Public Sub RatingsFollowTheirBands()
         Assert.Equal(DilutionOfPrecisionRating.Ideal, New DilutionOfPrecision(DilutionOfPrecisionType.Horizontal, 1).Rating)
+        Assert.Equal(DilutionOfPrecisionRating.Ideal, New DilutionOfPrecision(DilutionOfPrecisionType.Horizontal, 0.8).Rating)
+        ' A reading outside 0..50 is taken as 50, "unknown".
+        Dim unknown As New DilutionOfPrecision(DilutionOfPrecisionType.Horizontal, -3)
+        Assert.Equal(50.0, unknown.Value)
+        Assert.Equal(DilutionOfPrecisionRating.Poor, unknown.Rating)
         Assert.Equal(DilutionOfPrecisionRating.Excellent, New DilutionOfPrecision(DilutionOfPrecisionType.Horizontal, 2.5).Rating)
         Assert.Equal(DilutionOfPrecisionRating.Moderate, New DilutionOfPrecision(DilutionOfPrecisionType.Mean, 7).Rating)
         Assert.Equal(DilutionOfPrecisionRating.Poor, New DilutionOfPrecision(DilutionOfPrecisionType.Vertical, 25).Rating)
