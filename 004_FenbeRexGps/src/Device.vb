@@ -362,6 +362,7 @@ Public NotInheritable Class Device
             ' stopped nothing more can be sent.
             Receiver.GarminBinaryInterpreter.Send(GarminCommandType.TurnOffPower)
             Receiver.Stop()
+            Receiver.SetPoweredOff()
         Catch ex As Exception
             Throw New GpsException("Unable to shut down the GPS device.", ex)
         End Try

@@ -72,13 +72,14 @@ Friend Class NmeaInterpreter
 
     Dim pLastProcessedSentence As String
     ''' <summary>
-    ''' Returns how many bytes were consumed: up to the line end of the last complete sentence, so
-    ''' a sentence still missing its line end stays for the next call. With parsePartial, a last
-    ''' sentence that has its "*hh" but no line end yet is taken too.
+    ''' Returns how many bytes were consumed: up to the line end of the last complete sentence
+    ''' whose checksum is right, so a sentence still missing its line end stays for the next call,
+    ''' and bytes holding no good sentence (another protocol, a wrong baud rate) count as nothing.
+    ''' With parsePartial, a last sentence that has its "*hh" but no line end yet is taken too.
+    ''' The device's protocol becomes Nmea only when a sentence is taken.
     ''' </summary>
     Public Function Parse(ByVal data() As Byte, ByVal parsePartial As Boolean) As Integer Implements IGpsDataInterpreter.Parse
         Dim DataAsString As String = ASCIIEncoding.ASCII.GetString(data, 0, data.Length)
-        Receiver.Device.SetProtocol(Protocol.Nmea)
 
         Try
             Dim lastSuccessfullyParsed As Integer
@@ -90,7 +91,7 @@ Friend Class NmeaInterpreter
                 Dim endSentence As Integer = DataAsString.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf}, beginSentence)
                 If endSentence = -1 Then
                     Dim star As Integer = DataAsString.IndexOf("*", beginSentence)
-                    If Not parsePartial OrElse star = -1 OrElse DataAsString.Length - star <> 3 Then Return beginSentence
+                    If Not parsePartial OrElse star = -1 OrElse DataAsString.Length - star <> 3 Then Return lastSuccessfullyParsed
                     endSentence = DataAsString.Length
                 End If
                 ' A "$" inside the line means the sentence before it was cut off; only the last
@@ -98,12 +99,15 @@ Friend Class NmeaInterpreter
                 beginSentence = DataAsString.LastIndexOf("$", endSentence - 1, endSentence - beginSentence)
                 pLastProcessedSentence = DataAsString.Substring(beginSentence, endSentence - beginSentence)
 
-                ParseSentence(pLastProcessedSentence)
+                Dim taken As Boolean = ParseSentence(pLastProcessedSentence)
 
                 searchPos = endSentence
                 If searchPos < DataAsString.Length AndAlso DataAsString.Chars(searchPos) = ControlChars.Cr Then searchPos += 1
                 If searchPos < DataAsString.Length AndAlso DataAsString.Chars(searchPos) = ControlChars.Lf Then searchPos += 1
-                lastSuccessfullyParsed = searchPos
+                If taken Then
+                    Receiver.Device.SetProtocol(Protocol.Nmea)
+                    lastSuccessfullyParsed = searchPos
+                End If
             End While
         Catch ex As Exception
             Throw New ParsingException("Error while parsing raw data from the GPS device.", ex, pLastProcessedSentence)
@@ -112,14 +116,14 @@ Friend Class NmeaInterpreter
 
     ''' <summary>
     ''' Checks the checksum, then hands the fields to the reader for the sentence type. A wrong or
-    ''' missing checksum raises ParsingErrorOccurred and the sentence is not taken.
+    ''' missing checksum raises ParsingErrorOccurred and the sentence is not taken (False).
     ''' </summary>
-    Private Sub ParseSentence(ByVal sentence As String)
+    Private Function ParseSentence(ByVal sentence As String) As Boolean
         Dim star As Integer = sentence.IndexOf("*")
         Dim sum As Integer
         If star = -1 OrElse sentence.Length < star + 3 OrElse Not Integer.TryParse(sentence.Substring(star + 1, 2), NumberStyles.HexNumber, CultureInfo.InvariantCulture, sum) OrElse sum <> GetChecksum(ASCIIEncoding.ASCII.GetBytes(sentence)) Then
             RaiseEvent ParsingErrorOccurred(Me, New ParsingErrorEventArgs(New ParsingException("The NMEA sentence has a missing or wrong checksum.", Nothing, sentence)))
-            Exit Sub
+            Return False
         End If
         Dim f() As String = sentence.Substring(1, star - 1).Split(","c)
         Dim id As String = f(0)
@@ -136,14 +140,15 @@ Friend Class NmeaInterpreter
                 Case "PGRME" : ParsePgrme(f)
                 Case Else
                     RaiseEvent UnrecognizedSentenceReceived(Me, New SentenceEventArgs(sentence, SentenceType.Unrecognized))
-                    Exit Sub
+                    Return True
             End Select
         Catch ex As Exception
             RaiseEvent ParsingErrorOccurred(Me, New ParsingErrorEventArgs(New ParsingException("Invalid or corrupt NMEA " & id & " information was received.", ex, sentence)))
-            Exit Sub
+            Return True
         End Try
         RaiseEvent SentenceReceived(Me, New SentenceEventArgs(sentence, SentenceType.Recognized))
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>The field as a number, or Nothing when it is absent or empty.</summary>
     Private Shared Function Num(ByVal f() As String, ByVal i As Integer) As Nullable(Of Double)

@@ -497,6 +497,13 @@ Public NotInheritable Class Receiver
       RaiseEvent ErrorOccurred(Me, New ErrorEventArgs(New GpsException("User application raised an error during a GPS event handler.", ex)))
     End Try
   End Sub
+  Friend Sub SetPoweredOff()
+    Try
+      RaiseEvent PoweredOff(Me, EventArgs.Empty)
+    Catch ex As Exception
+      RaiseEvent ErrorOccurred(Me, New ErrorEventArgs(New GpsException("User application raised an error during a GPS event handler.", ex)))
+    End Try
+  End Sub
   Friend Sub SetProgress(ByVal minimum As Integer, ByVal value As Integer, ByVal maximum As Integer)
     RaiseEvent DownloadProgress(Me, New ProgressEventArgs(minimum, value, maximum))
   End Sub
@@ -653,7 +660,8 @@ Public NotInheritable Class Receiver
   End Sub
   ''' <summary>
   ''' bIsFixObtained is read before it is updated. The wait flag is therefore cleared by a call
-  ''' made while a fix is already held, not by the call that first records the fix.
+  ''' made while a fix is already held, not by the call that first records the fix. A lost fix
+  ''' sets it again, so a later WaitForFix waits for the fix to come back.
   ''' </summary>
   Friend Sub SetIsFixed(ByVal Value As Boolean)
     If bIsFixObtained Then bIsWaitingForFix = False
@@ -661,6 +669,7 @@ Public NotInheritable Class Receiver
     ' their handlers go back to the interpreter that reported the change.
     If bIsFixObtained = Value Then Exit Sub
     bIsFixObtained = Value
+    If Not Value Then bIsWaitingForFix = True
     Try
       If bIsFixObtained Then
         RaiseEvent FixObtained(Me, EventArgs.Empty)
@@ -1285,15 +1294,16 @@ Public NotInheritable Class Receiver
   ''' </summary>
   Public Shared ReadOnly Property MagneticBearing() As Azimuth
     Get
-      ' East variation is added and west is subtracted, then the result is brought into the
-      ' range 0 to 360. For example, a bearing of 10 with 15 W gives -5, which becomes 355. A
-      ' bearing of 350 with 20 E gives 370, which becomes 10.
+      ' East variation is subtracted and west is added (true 084.4 with 3.1 W is magnetic
+      ' 087.5), then the result is brought into the range 0 to 360. For example, a bearing of
+      ' 10 with 15 E gives -5, which becomes 355. A bearing of 350 with 20 W gives 370, which
+      ' becomes 10.
       Dim BearingTemp As Double = pAzimuth.DecimalDegrees
       Select Case oMagneticVariation.Hemisphere
         Case LongitudeHemisphere.East
-          BearingTemp += oMagneticVariation.DecimalDegrees
+          BearingTemp -= oMagneticVariation.DecimalDegrees
         Case LongitudeHemisphere.West
-          BearingTemp -= Math.Abs(oMagneticVariation.DecimalDegrees)
+          BearingTemp += Math.Abs(oMagneticVariation.DecimalDegrees)
       End Select
       If BearingTemp < 0 Then BearingTemp = 360 - (Math.Abs(BearingTemp) Mod 360)
       ' This has to follow the negative case. A sum of exactly -360 first becomes 360 - 0 = 360,

@@ -35,8 +35,16 @@ Module Program
         Return 0
     End Function
 
+    ' Device.Settings keeps what was asked for (Automatic detects again on each reconnect); the
+    ' Connecting event carries the port and baud rate actually opened.
+    Private Opening As DeviceSettings
+
+    Private Sub Gps_Connecting(ByVal sender As Object, ByVal e As DeviceSettingsEventArgs) Handles Gps.Connecting
+        Opening = e.DeviceSettings
+    End Sub
+
     Private Sub Gps_Connected(ByVal sender As Object, ByVal e As EventArgs) Handles Gps.Connected
-        Console.WriteLine("Connected on {0} at {1} baud", Gps.Device.Settings.ComPort, CInt(Gps.Device.Settings.BaudRate))
+        Console.WriteLine("Connected on {0} at {1} baud", Opening.ComPort, CInt(Opening.BaudRate))
     End Sub
 
     Private Sub Gps_DeviceDetected(ByVal sender As Object, ByVal e As DeviceSettingsEventArgs) Handles Gps.DeviceDetected
@@ -86,6 +94,10 @@ Module Program
             Console.WriteLine("Powering off the unit")
             Gps.Device.PowerOff()
         End If
+    End Sub
+
+    Private Sub Gps_PoweredOff(ByVal sender As Object, ByVal e As EventArgs) Handles Gps.PoweredOff
+        Console.WriteLine("Powered off")
     End Sub
 
     Private Sub Gps_Timeout(ByVal sender As Object, ByVal e As EventArgs) Handles Gps.Timeout

@@ -152,6 +152,21 @@ Public Class GarminBinaryTests
         End Using
     End Sub
 
+    ' Receiver.Parse hands the bytes to every interpreter that finds its start in them, so a
+    ' packet holding "$" (0x24) reaches the NMEA interpreter too.
+    <Fact>
+    Public Sub PacketHoldingADollarSignLeavesTheProtocolAtGarminBinary()
+        Dim gps As New Receiver()
+        Dim packet() As Byte = Frame(ACK, New Byte() {&H24, 0})
+        DirectCast(gps.GarminBinaryInterpreter, IGpsDataInterpreter).Parse(packet, False)
+        Dim changes As Integer
+        AddHandler gps.Device.ProtocolChanged, Sub(s, e) changes += 1
+        Assert.True(gps.NmeaInterpreter.GetRecognizedPosition(packet).Index > -1)
+        Assert.Equal(0, DirectCast(gps.NmeaInterpreter, IGpsDataInterpreter).Parse(packet, False))
+        Assert.Equal(Protocol.GarminBinary, gps.Device.Protocol)
+        Assert.Equal(0, changes)
+    End Sub
+
     <Fact>
     Public Sub PacketWithBadChecksumIsRefused()
         Using line As New SerialLine(ComPort.COM10, "garmin", "waypoints.txt"), gps As New Receiver(ComPort.COM10), host As New Host(gps)

@@ -43,10 +43,12 @@ Public Class NmeaInterpreterTests
         Assert.Equal(231.8, Receiver.Bearing.DecimalDegrees, 3)
         Assert.Equal(2.4, r.MagneticVariation.DecimalDegrees, 3)
         Assert.Equal(LongitudeHemisphere.East, r.MagneticVariation.Hemisphere)
-        ' The magnetic bearing adds an easterly variation and takes a westerly one away.
-        Assert.Equal(234.2, Receiver.MagneticBearing.DecimalDegrees, 3)
-        Feed(r, "$GPRMC,083559.00,A,4717.1130,N,00833.9150,E,012.5,231.8,070324,002.4,W,A*2C" & vbCrLf)
+        ' Magnetic is true less an easterly variation, plus a westerly one.
         Assert.Equal(229.4, Receiver.MagneticBearing.DecimalDegrees, 3)
+        ' The sample log's VTG gives the magnetic course beside RMC's true course and 3.1° W.
+        Feed(r, "$GPRMC,123519.00,A,4807.0380,N,01131.0000,E,022.4,084.4,151226,003.1,W,D*20" & vbCrLf & _
+                "$GPVTG,084.4,T,087.5,M,022.4,N,041.5,K,D*20" & vbCrLf)
+        Assert.Equal(87.5, Receiver.MagneticBearing.DecimalDegrees, 3)
     End Sub
 
     <Fact>
@@ -140,10 +142,13 @@ Public Class NmeaInterpreterTests
         AddHandler r.ParsingErrorOccurred, Sub(s, e) errors.Add(e)
         Feed(r, "$GPVTG,147.3,T,150.1,M,008.6,N,015.9,K,A*24" & vbCrLf)
         Dim bad As String = "$GPVTG,033.0,T,035.8,M,004.1,N,007.6,K,A*00"
-        Feed(r, bad & vbCrLf)
+        ' Nothing is consumed for a bad sentence alone; one before a good sentence goes with it.
+        Assert.Equal(0, Feed(r, bad & vbCrLf))
         Assert.Equal(147.3, Receiver.Bearing.DecimalDegrees, 3)
         Assert.Equal(1, errors.Count)
         Assert.Equal(bad, errors(0).ParsingException.Sentence)
+        Dim good As String = "$GPGLL,5130.4380,N,00007.6490,W,115923.00,A,A*72" & vbCrLf
+        Assert.Equal(bad.Length + 2 + good.Length, Feed(r, bad & vbCrLf & good))
     End Sub
 
     <Fact>

@@ -33,6 +33,12 @@ Public Class ReceiverTests
         Assert.True(r.IsPositionObtained)
         Assert.True(r.WaitForFix(300))
         Assert.True(r.WaitForPosition(300))
+        ' Once the fix is held its wait is over; when the fix is lost, a WaitForFix waits again.
+        NmeaInterpreterTests.Feed(r, "$GPGGA,101530.00,3352.2740,S,15112.4620,W,1,07,1.3,85.2,M,22.1,M,,*5E" & vbCrLf)
+        Assert.False(r.IsWaitingForFix)
+        NmeaInterpreterTests.Feed(r, "$GPGGA,101531.00,3352.2740,S,15112.4620,W,0,00,,,M,,M,,*7B" & vbCrLf)
+        Assert.False(r.IsFixObtained)
+        Assert.True(r.IsWaitingForFix)
     End Sub
 
 End Class
