@@ -238,6 +238,12 @@ Partial Public Class SatelliteViewer
                 Exit Property
             End If
             Me.lRotationMode = Value
+            ' The cached satellite offsets hold the rotation of the mode, so they are recomputed.
+            If Not Me.oReceiver Is Nothing Then
+                For Each s As Satellite In Me.oReceiver.Satellites
+                    Me.CalculateSatellite(s)
+                Next
+            End If
             Me.Invalidate()
         End Set
     End Property
@@ -662,9 +668,15 @@ Partial Public Class SatelliteViewer
         End Get
         Set(ByVal Value As Receiver)
             ' Assigning a WithEvents field unhooks the handlers from the old receiver and
-            ' hooks them to the new one. After that the layout pass is rerun.
+            ' hooks them to the new one. After that the layout pass is rerun, and the new
+            ' receiver's satellites are placed (the centre setters skip an unchanged size).
             Me.oReceiver = Value
             SatelliteViewer_Resize(Nothing, Nothing)
+            If Not Me.oReceiver Is Nothing Then
+                For Each s As Satellite In Me.oReceiver.Satellites
+                    Me.CalculateSatellite(s)
+                Next
+            End If
         End Set
     End Property
 

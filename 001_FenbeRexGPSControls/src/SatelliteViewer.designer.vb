@@ -190,11 +190,15 @@ Friend Class SatelliteViewerDesigner
                     .DrawRectangle(SatellitePen, SatelliteX - 10, SatelliteY - 8, 5, 16)
                     .DrawRectangle(SatellitePen, SatelliteX + 5, SatelliteY - 8, 5, 16)
                 End With
+                SatelliteBrush.Dispose()
+                SatellitePen.Dispose()
                 If pSatelliteViewer.IsSatellitePrcVisible Then
                     DrawCenteredText(G, Satellite.PRC.ToString, pSatelliteViewer.PrcFont, New System.Drawing.SolidBrush(pSatelliteViewer.PrcColor), SatelliteX, SatelliteY + 16)
                 End If
             End If
         Next
+        FixLinePen.Dispose()
+        ArrowPen.Dispose()
     End Sub
 
     Private Sub DrawCenteredText(ByVal g As System.Drawing.Graphics, _

@@ -173,6 +173,14 @@ Public Class SatelliteViewer
             End If
 
             lRotationMode = Value
+
+            ' The satellite offsets hold the rotation of the mode, so they are recalculated.
+            If Not oReceiver Is Nothing Then
+                For Each q As Satellite In oReceiver.Satellites
+                    CalculateSatellite(q)
+                Next
+            End If
+
             Invalidate()
 
         End Set
@@ -636,9 +644,15 @@ Public Class SatelliteViewer
         Set(ByVal Value As Receiver)
             ' Assigning a WithEvents field moves the Handles subscriptions from the previous
             ' receiver to the new one. Assigning Nothing detaches them and leaves only the
-            ' compass drawn.
+            ' compass drawn. The centre setters skip an unchanged size, so the new receiver's
+            ' satellites are calculated here.
             oReceiver = Value
             SatelliteViewer_Resize(Nothing, Nothing)
+            If Not oReceiver Is Nothing Then
+                For Each q As Satellite In oReceiver.Satellites
+                    CalculateSatellite(q)
+                Next
+            End If
         End Set
     End Property
 
