@@ -229,25 +229,28 @@ Public NotInheritable Class Azimuth
         Return Convert.ToInt32(System.Math.Truncate(value))
     End Function
     ''' <summary>
-    ''' Works on the magnitude only, so Hours is never negative after DecimalDegrees is set. For
-    ''' example, 123.5125 becomes 123, then 30.75 minutes, then 30 minutes and 45 seconds.
+    ''' Works on the magnitude, then gives Hours the sign of the value. For example, 123.5125
+    ''' becomes 123 hours, 30 minutes and 45 seconds, and -30.5 becomes -30 hours and 30
+    ''' minutes. The split works on whole seconds rounded to a millionth, so 30.7 stays 42
+    ''' minutes, not 41 minutes and 60 seconds.
     ''' </summary>
     Private Sub SetSexagesimal()
-        lHours = IntegerPortion(System.Math.Abs(dDecimalDegrees))
-        Dim decMinutes As Double = (System.Math.Abs(dDecimalDegrees) - lHours) * 60
-        lMinutes = IntegerPortion(decMinutes)
-        Dim decSeconds As Double = (decMinutes - lMinutes) * 60
-        dSeconds = decSeconds
+        Dim totalSeconds As Double = System.Math.Round(System.Math.Abs(dDecimalDegrees) * 3600, 6)
+        lHours = IntegerPortion(totalSeconds / 3600)
+        lMinutes = IntegerPortion(totalSeconds / 60) Mod 60
+        dSeconds = totalSeconds Mod 60
+        If dDecimalDegrees < 0 Then lHours = -lHours
     End Sub
     ''' <summary>
-    ''' A negative Hours makes the minutes and seconds count negative too. For example, -12, 30
-    ''' and 0 give -12.5 rather than -11.5.
+    ''' A negative Hours makes the minutes and seconds count negative too, as does a zero Hours
+    ''' on a negative value. For example, -12, 30 and 0 give -12.5 rather than -11.5, and
+    ''' setting 15 minutes on -0.5 gives -0.25.
     ''' </summary>
     Private Sub SetDecimalDegrees()
         Dim dVal As Double = 0
 
         ' Calculate decimal degrees
-        If Hours < 0 Then
+        If Hours < 0 Or (Hours = 0 And dDecimalDegrees < 0) Then
             dVal = -(System.Math.Abs(Hours) + (Minutes / 60) + (Seconds / 3600))
         Else
             dVal = Hours + (Minutes / 60) + (Seconds / 3600)
@@ -305,10 +308,12 @@ Public NotInheritable Class Azimuth
 
     ''' <summary>
     ''' Bands are tested in order, so a boundary shared by two bands goes to the earlier one.
-    ''' For example, 11.25 is North.
+    ''' For example, 11.25 is North. A negative bearing is read as the same bearing plus 360,
+    ''' so -30 is NorthNorthWest.
     ''' </summary>
     Public Function ToCardinalDirection() As CardinalDirection
         Try
+            If DecimalDegrees < 0 Then Return New Azimuth(DecimalDegrees Mod 360 + 360).ToCardinalDirection()
             If (DecimalDegrees >= 348.75 And DecimalDegrees < 360) _
                     Or (DecimalDegrees >= 0 And DecimalDegrees <= 11.25) Then
                 Return CardinalDirection.North
@@ -355,12 +360,12 @@ Public NotInheritable Class Azimuth
         Return ToString(format, Nothing)
     End Function
     ''' <summary>
-    ''' "g" expands to "hhh.h°", and each run of H, M or S letters becomes a numeric pattern
-    ''' with the letters turned into zeros.
+    ''' "g" or Nothing expands to "hhh.h°", and each run of H, M or S letters becomes a numeric
+    ''' pattern with the letters turned into zeros.
     ''' </summary>
     Public Overloads Function ToString(ByVal format As String, ByVal formatProvider As IFormatProvider) As String Implements IFormattable.ToString
         Try
-            If format = "g" Then format = "hhh.h°"
+            If format = "g" Or format Is Nothing Then format = "hhh.h°"
 
             ' This runs before uppercasing, so only a lowercase d is treated as degrees.
             ' Uppercasing then makes h, m and s case-insensitive.

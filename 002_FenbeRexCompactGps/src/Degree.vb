@@ -329,9 +329,9 @@ Public NotInheritable Class Degree
     End Function
     Public Overloads Function ToString(ByVal format As String, ByVal formatProvider As IFormatProvider) As String Implements IFormattable.ToString
         Try
-            ' "g" gives degrees, minutes, seconds and the first letter of the hemisphere. For
-            ' example, 35, 18 and 23 North become 035°18'23.000"N.
-            If format = "g" Then format = "hhh°mm'ss.sss""i"
+            ' "g" or Nothing gives degrees, minutes, seconds and the first letter of the
+            ' hemisphere. For example, 35, 18 and 23 North become 035°18'23.000"N.
+            If format = "g" Or format Is Nothing Then format = "hhh°mm'ss.sss""i"
 
             format = format.Replace("d", "h")
             format = format.ToUpper

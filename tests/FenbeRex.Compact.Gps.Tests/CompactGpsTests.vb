@@ -7,16 +7,30 @@ Public Class CompactGpsTests
         Dim az As Azimuth = Azimuth.Parse("30°6'N")
         Assert.Equal(30.1, az.DecimalDegrees, 6)
         Assert.Equal("030.1°", az.ToString())
+        Assert.Equal("030.1°", String.Format("{0}", az))
         Assert.Equal(CardinalDirection.NorthNorthEast, az.ToCardinalDirection())
     End Sub
 
-    ' The 16-point compass: point i is centred on i × 22.5° and covers 11.25° either side.
+    ' The 16-point compass: point i is centred on i × 22.5° and covers 11.25° either side; a
+    ' negative bearing is the same bearing plus 360°.
     <Fact>
     Public Sub AzimuthCompassPointsAreCentredOnTheirDirections()
-        For Each bearing As Double In New Double() {0, 22.5, 30.1, 45, 67.5, 100, 200, 250, 337.5, 350}
-            Dim expected As CardinalDirection = CType(CInt(Math.Floor((bearing + 11.25) / 22.5)) Mod 16, CardinalDirection)
+        For Each bearing As Double In New Double() {0, 22.5, 30.1, 45, 67.5, 100, 200, 250, 337.5, 350, -30, -100}
+            Dim expected As CardinalDirection = CType((CInt(Math.Floor((bearing + 11.25) / 22.5)) + 16) Mod 16, CardinalDirection)
             Assert.Equal(expected, New Azimuth(bearing).ToCardinalDirection())
         Next
+    End Sub
+
+    ' -30.5° is -30° 30', so 15' makes -30.25°; -0.5° with 30" makes -(30' 30"); 0.7° is 42'.
+    <Fact>
+    Public Sub AzimuthSexagesimalPartsKeepTheSignAndWholeMinutes()
+        Dim az As New Azimuth(-30.5)
+        az.Minutes = 15
+        Assert.Equal(-30.25, az.DecimalDegrees, 9)
+        az = New Azimuth(-0.5)
+        az.Seconds = 30
+        Assert.Equal(-(30 / 60 + 30 / 3600), az.DecimalDegrees, 9)
+        Assert.Equal("030°42'00""", New Azimuth(30.7).ToString("hhh°mm'ss"""))
     End Sub
 
     <Fact>
@@ -24,6 +38,7 @@ Public Class CompactGpsTests
         Dim lat As Degree = Degree.Parse("33°51'54""S")
         Assert.Equal(-33.865, lat.DecimalDegrees, 6)
         Assert.Equal("033°51'54.000""S", lat.ToString())
+        Assert.Equal("033°51'54.000""S", String.Format("{0}", lat))
         Assert.Equal(-33.865 * Math.PI / 180, lat.ToRadians(), 9)
     End Sub
 
