@@ -31,6 +31,18 @@ Public Class FenbeRexTests
         Assert.Equal("40°25'0""N", New Degree("40°25'00""N").ToSexagesimal())
     End Sub
 
+    <Fact>
+    Public Sub DegreeRaisesValueChangedForANewValue()
+        Dim lon As New Degree(10.5, DegreeIndicator.East)
+        Dim changes As New List(Of DegreeEventArgs)
+        AddHandler lon.ValueChanged, Sub(sender, e) changes.Add(e)
+        lon.DecimalDegrees = 20.25
+        lon.DecimalDegrees = 20.25
+        Assert.Equal(1, changes.Count)
+        Assert.Same(lon, changes(0).Degree)
+        Assert.Equal(DegreeType.Longitude, changes(0).DegreeType)
+    End Sub
+
     ' Nashville (BNA) to Los Angeles (LAX): the published great-circle figure is 2887.26 km on a
     ' 6372.8 km sphere, which is 2886.44 km on the 6371 km sphere used here; the initial bearing is
     ' 274.59 degrees.
@@ -56,9 +68,33 @@ Public Class FenbeRexTests
         Assert.True(New Distance("5280 ft").Equals(1, DistanceUnits.StatuteMiles))
     End Sub
 
+    ' Text from ToString parses back in the same culture, also where the decimal separator is a
+    ' comma: one and a half kilometres stays 1.5 km.
+    <Fact>
+    Public Sub DistanceTextRoundTripsInACommaCulture()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim parsed As New Distance(New Distance(1.5, DistanceUnits.Kilometers).ToString())
+            Assert.Equal(1.5, parsed.Value)
+            Assert.Equal(DistanceUnits.Kilometers, parsed.Units)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     <Fact>
     Public Sub SpeedConvertsBetweenUnits()
         Assert.Equal(53.9957, New Speed(100, SpeedUnits.KilometersPerHour).ToKnots().Value, 3)
+    End Sub
+
+    ' The twelve channels are fixed: Clear is refused, and every channel stays reachable.
+    <Fact>
+    Public Sub SatellitesCannotBeCleared()
+        Dim channels As New Satellites()
+        Assert.Throws(Of GPSException)(Sub() channels.Clear())
+        Assert.Equal(12, channels.Count)
+        Assert.NotNull(channels(11))
     End Sub
 
     <Fact>

@@ -396,7 +396,7 @@ Namespace FenbeRex.GPS
                 ' Mod keeps the sign: -370 becomes -10 and 400 becomes 40.
                 Me.dDecimalDegrees = (value Mod 360)
                 SetSexagesimal()
-
+                RaiseEvent ValueChanged(Me, New DegreeEventArgs(If(Me.Indicator < DegreeIndicator.East, DegreeType.Latitude, DegreeType.Longitude), Me))
             End Set
         End Property
 

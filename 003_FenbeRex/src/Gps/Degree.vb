@@ -179,6 +179,7 @@ Namespace FenbeRex.Gps
                 If dDecimalDegrees <> Value Then
                     dDecimalDegrees = Value Mod 360
                     SetSexagesimal()
+                    RaiseEvent ValueChanged(Me, New DegreeEventArgs(If(Indicator < DegreeIndicator.East, DegreeType.Latitude, DegreeType.Longitude), Me))
                 End If
             End Set
         End Property
@@ -186,13 +187,13 @@ Namespace FenbeRex.Gps
         ''' <summary>
         ''' Gets or sets value of Degree in minutes (including decimal minutes).
         ''' </summary>
-        ''' <value>Integer.</value>
-        ''' <remarks>When setting this property, value of seconds will be multiplied by 3600 and divided by hours (3600/60/60) to calculate value to set to DecimalDegrees.</remarks>
-        Public Property DecimalMinutes() As Integer
+        ''' <value>Double.</value>
+        ''' <remarks>When setting this property, the fraction of a minute is multiplied by 60 to give the seconds, and DecimalDegrees is recalculated.</remarks>
+        Public Property DecimalMinutes() As Double
             Get
-                Return Me.Minutes + (Me.Seconds / 3600)
+                Return Me.Minutes + (Me.Seconds / 60)
             End Get
-            Set(ByVal Value As Integer)
+            Set(ByVal Value As Double)
                 lMinutes = IntegerPortion(Value)
                 Dim dSeconds As Double = (Value - lMinutes) * 60
                 Me.dSeconds = dSeconds
@@ -422,10 +423,10 @@ Namespace FenbeRex.Gps
                             oDegree.DecimalDegrees = CDbl(sHours)
                         End If
                     Else
-                        ' Fixed layout DDDMMSSI with whole seconds, e.g. 0164951S. Any 8-character
-                        ' string without a degree sign lands here, even one holding a decimal
-                        ' point, so the decimal branch only sees other lengths.
-                        If value.Length = 8 Then
+                        ' Fixed layout DDDMMSSI with whole seconds, e.g. 0164951S. An 8-character
+                        ' string without a degree sign or a decimal point lands here; one with a
+                        ' decimal point, such as 16.8308S, goes to the decimal branch.
+                        If value.Length = 8 And value.IndexOf(".") = -1 Then
                             ' Input string accepts a length of 8. Parse according to position.
                             sHours = value.Substring(0, 3)
                             sMinutes = value.Substring(3, 2)
@@ -621,10 +622,10 @@ Namespace FenbeRex.Gps
                         ' If the hours (degree) format contains a decimal, we use those values for decimal degrees.
                         ' There can be no value beyond the left-most value that resembles a decimal.
                         bDecimal = True
-                        format = format.Replace(sPlaceHolder, Math.Abs(Hours).ToString(oNotation).ToString)
+                        format = format.Replace(sPlaceHolder, Math.Abs(DecimalDegrees).ToString(oNotation).ToString)
                     Else
                         ' Otherwise, we know we're working with whole hours (degrees).
-                        format = format.Replace(sPlaceHolder, Math.Abs(DecimalDegrees).ToString(oNotation).ToString)
+                        format = format.Replace(sPlaceHolder, Math.Abs(Hours).ToString(oNotation).ToString)
                     End If
                 End If
 
@@ -644,11 +645,11 @@ Namespace FenbeRex.Gps
                             Throw New ArgumentException("Only the right-most value of a sexigesimal may be formatted as a decimal.")
                         Else
                             bDecimal = True
-                            format = format.Replace(sPlaceHolder, Minutes.ToString(oNotation).ToString)
+                            format = format.Replace(sPlaceHolder, DecimalMinutes.ToString(oNotation).ToString)
                         End If
                     Else
                         ' Otherwise, we use the minutes value.
-                        format = format.Replace(sPlaceHolder, DecimalMinutes.ToString(oNotation).ToString)
+                        format = format.Replace(sPlaceHolder, Minutes.ToString(oNotation).ToString)
                     End If
                 End If
 
@@ -703,14 +704,11 @@ Namespace FenbeRex.Gps
         End Function
 
         ''' <summary>
-        ''' Truncates toward zero by cutting the text form at its first dot: with a dot separator,
-        ''' 16.83 gives 16 and -16.83 gives -16.
+        ''' Truncates toward zero: 16.83 gives 16 and -16.83 gives -16.
         ''' </summary>
         Private Function IntegerPortion(ByVal Value As Double) As Integer
             ' This function excludes decimal values. Mainly used to get a value of Degree w/o decimal values.
-            Dim sValue As String = Value.ToString
-            If sValue.IndexOf(".") > -1 Then sValue = sValue.Substring(0, sValue.IndexOf("."))
-            Return Convert.ToInt32(sValue)
+            Return CInt(Math.Truncate(Value))
         End Function
         Private Sub SetSexagesimal()
             ' The parts come from the magnitude, so minutes and seconds are never negative.
@@ -729,10 +727,10 @@ Namespace FenbeRex.Gps
             If Indicator = DegreeIndicator.West Or Indicator = DegreeIndicator.South Then lHours = -Math.Abs(lHours)
         End Sub
         Private Sub SetDecimalDegrees()
-            ' The sign of Hours applies to the whole sum, with minutes and seconds added to its
-            ' magnitude: -16, 49, 51 gives -16.830833. No Mod 360 is applied here, so parts
-            ' totalling 400° stay 400.
-            If Hours < 0 Then
+            ' The sign of Hours, or a South or West indicator at 0 hours, applies to the whole sum,
+            ' with minutes and seconds added to its magnitude: -16, 49, 51 gives -16.830833. No
+            ' Mod 360 is applied here, so parts totalling 400° stay 400.
+            If Hours < 0 Or Indicator = DegreeIndicator.South Or Indicator = DegreeIndicator.West Then
                 dDecimalDegrees = -(Math.Abs(Hours) + (Minutes / 60) + (Seconds / 3600))
             Else
                 dDecimalDegrees = Hours + (Minutes / 60) + (Seconds / 3600)

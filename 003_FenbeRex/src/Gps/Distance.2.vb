@@ -79,9 +79,10 @@ Namespace FenbeRex.GPS
         End Sub
 
         ''' <summary>
-        ''' Parses text such as "5 km" or "1,500 ft". Commas are removed first, so "1,500" becomes
-        ''' 1500. The last digit splits the number from the unit. For "5 KM" that digit is at index
-        ''' 0, so the number is "5" and the unit is "KM". The outer Catch turns every failure into
+        ''' Parses text such as "5 km" or "1,500 ft". The current culture's group separators are
+        ''' removed first, so in English "1,500" becomes 1500, while a decimal comma stays. The last
+        ''' digit splits the number from the unit. For "5 KM" that digit is at index 0, so the
+        ''' number is "5" and the unit is "KM". The outer Catch turns every failure into
         ''' InvalidFormatError, including the value and unit errors thrown inside. That covers text
         ''' with no digit at all, where the Substring calls fail.
         ''' </summary>
@@ -90,7 +91,7 @@ Namespace FenbeRex.GPS
             Dim sNumber, sUnits As String
             Dim iDigit As Integer
             Try
-                Value = Value.ToUpper().Replace(",", "")
+                Value = Value.ToUpper().Replace(Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, "")
                 ' The scan runs from the end, so digits inside the unit text are never reached
                 ' before the last numeric digit.
                 For iIndex = Value.Length - 1 To 0 Step -1

@@ -17,7 +17,7 @@ Public Class Longitude(Of eMinutes As New)
 #Region " Class-Level Declarations "
 
     ''' <summary>
-    ''' Thrown by Normalize when the half-turn count is outside -1 to 1.
+    ''' Thrown by Normalize when the half-turn count is outside -2 to 2.
     ''' </summary>
     Friend Const MagnitudeError As String = _
         "Longitude magnitude is less than -180 or greater than 180."
@@ -183,11 +183,13 @@ Public Class Longitude(Of eMinutes As New)
             value = 180.0# - (value Mod 180.0#)
         End If
 
+        ' A count of 2 or -2 has already taken off a whole turn (359.6 gives -0.4); a count of 1
+        ' or -1 needs one more half-turn to the other side (350 gives 170, then -10).
         Select Case multiplier
-            Case 0
+            Case 0, -2, 2
                 Return value
             Case -1, 1
-                Return value * -1
+                Return value - multiplier * 180
 
             Case Else
                 Throw New GpsException(Longitude(Of eMinutes).MagnitudeError)

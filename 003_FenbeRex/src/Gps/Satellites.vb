@@ -88,9 +88,9 @@ Public NotInheritable Class Satellites
 
 #Region "Private Methods"
 
-    Private Sub Clear()
-        ' This always throws. The twelve channels are created once and wired to the handlers
-        ' below, so they are never removed.
+    Protected Overrides Sub OnClear()
+        ' CollectionBase.Clear calls this first, so Clear always throws. The twelve channels are
+        ' created once and wired to the handlers below, so they are never removed.
         Throw New GPSException("The satellites collection is managed internally and cannot be cleared.")
     End Sub
 

@@ -513,12 +513,14 @@ namespace FenbeRex.Gps
 					case "V": pZoneLetter = UtmZone.V; break;
 					case "W": pZoneLetter = UtmZone.W; break;
 					case "X": pZoneLetter = UtmZone.X; break;
+					default: if (letter.Length > 0) throw new ArgumentException("Invalid UTM zone letter."); break;
 				}
 
 				// The zone number and zone text are written directly, bypassing the ZoneNumber
-				// setter. ZoneChanged is raised once, even when the value is unchanged.
+				// setter. ZoneChanged is raised once, even when the value is unchanged. A zone
+				// without a letter keeps the letter it had, as the ZoneNumber setter does.
 				this.pZoneNumber = zoneNumber;
-				this.pZone = this.pZoneNumber + letter;
+				this.pZone = this.pZoneNumber + this.pZoneLetter.ToString();
 
 				if (this.ZoneChanged != null)
 					this.ZoneChanged(this, new UtmPositionEventArgs(this));
@@ -767,9 +769,9 @@ namespace FenbeRex.Gps
 		/// <remarks>The Equals method tests whether or not the current UtmPosition and specified UtmPosition are equal.  This method uses four decimals to equality, accurate to onetenth of a meter.</remarks>
 		public bool Equals(UtmPosition value)
 		{
-			// Only the zone letter and the two coordinates are compared, to four decimals of
-			// meters. The zone number is not compared.
-			if (this.ZoneLetter != value.ZoneLetter)
+			// The zone number, the zone letter and the two coordinates are compared, the
+			// coordinates to four decimals of meters.
+			if (this.ZoneNumber != value.ZoneNumber || this.ZoneLetter != value.ZoneLetter)
 				return false;
 			else if (this.Northing.Equals(value.Northing, 4) == false)
 				return false;
@@ -788,7 +790,7 @@ namespace FenbeRex.Gps
 		/// with two decimals is accurate to 100 meters, whereas a test accurate to  four decimals is accurate to one tenth of a meter.</remarks>
 		public bool Equals(UtmPosition value, int decimals)
 		{
-			if (this.ZoneLetter != value.ZoneLetter)
+			if (this.ZoneNumber != value.ZoneNumber || this.ZoneLetter != value.ZoneLetter)
 				return false;
 			else if (this.Northing.Equals(value.Northing, decimals) == false)
 				return false;
@@ -872,7 +874,8 @@ namespace FenbeRex.Gps
 
 				// Upper-casing happens first so that the unit and "ZONE" words are removed
 				// whatever their case. Commas become spaces so that they act as word separators.
-				value = value.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Replace(",", " ").Replace("M", "").Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim();
+				// A metre "M" is dropped from the coordinates below, because M is also a zone letter.
+				value = value.ToUpper(System.Globalization.CultureInfo.InvariantCulture).Replace(",", " ").Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim();
 
 				// A space before any letter is dropped so that a letter sticks to the number
 				// before it. For example, "15 R 385974 E 3328665 N" becomes "15R 385974E
@@ -971,7 +974,7 @@ namespace FenbeRex.Gps
 
 							// The markers are removed before the number is parsed. What remains
 							// must parse as a double under formatProvider.
-							string strippedEastingNorthing = combinedPosition.Replace("N", "").Replace("E", "");
+							string strippedEastingNorthing = combinedPosition.Replace("N", "").Replace("E", "").Replace("M", "");
 
 							if (isEasting)
 							{
@@ -1055,17 +1058,6 @@ namespace FenbeRex.Gps
 						break;
 				}
 
-				// The whole span from the first Z to the last Z is replaced by the zone text. The
-				// letters between them count as part of that span.
-				firstIndex = format.IndexOf("Z");
-				if (firstIndex > -1)
-				{
-					lastIndex = format.LastIndexOf("Z");
-					formatSegment = format.Substring(firstIndex, lastIndex - firstIndex + 1);
-
-					format = format.Replace(formatSegment, this.Zone);
-				}
-
 				firstIndex = format.IndexOf("E");
 				if (firstIndex > -1)
 				{
@@ -1090,6 +1082,18 @@ namespace FenbeRex.Gps
 					stringSegment = formatSegment.Replace("N", "0");
 
 					format = format.Replace(formatSegment, this.Northing.ToMeters().Value.ToString(stringSegment, culture));
+				}
+
+				// The whole span from the first Z to the last Z is replaced by the zone text. The
+				// letters between them count as part of that span. The zone goes in last, so its
+				// letter, such as the N of "15N", is never read as an easting or northing span.
+				firstIndex = format.IndexOf("Z");
+				if (firstIndex > -1)
+				{
+					lastIndex = format.LastIndexOf("Z");
+					formatSegment = format.Substring(firstIndex, lastIndex - firstIndex + 1);
+
+					format = format.Replace(formatSegment, this.Zone);
 				}
 
 				return format;

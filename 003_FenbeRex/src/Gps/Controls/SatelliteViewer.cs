@@ -286,7 +286,7 @@ namespace FenbeRex.Gps.Controls
 			}
 		}
 
-		[Category("Appearance"), DefaultValue(typeof(RegionShapeMode), "Square"), Description("Controls whether the control is drawn as an opaque square or circle shape.  Circular is used when the control is in front of an image or other controls.")]
+		[Category("Appearance"), DefaultValue(typeof(RegionShapeMode), "Circular"), Description("Controls whether the control is drawn as an opaque square or circle shape.  Circular is used when the control is in front of an image or other controls.")]
 		public RegionShapeMode RegionShape
 		{
 			get { return this.lRegionShape; }
@@ -664,8 +664,13 @@ namespace FenbeRex.Gps.Controls
 				oReceiver.SatellitePseudoRandomCodeChanged += oReceiver_SatelliteChanged;
 				oReceiver.SatelliteSignalToNoiseRatioChanged += oReceiver_SatelliteChanged;
 				oReceiver.BearingChanged += oReceiver_BearingChanged;
-				// Refreshes the sizes and region once a receiver is attached.
+				// Refreshes the sizes and region once a receiver is attached. The centre setters skip
+				// an unchanged size, so the new receiver's satellites are placed here.
 				SatelliteViewer_Resize(null, null);
+				foreach (Satellite oSatellite in oReceiver.Satellites)
+				{
+					CalculateSatellite(oSatellite);
+				}
 			}
 		}
 		#endregion
@@ -894,6 +899,7 @@ namespace FenbeRex.Gps.Controls
 				{
 					this.OnPaintAdornments(new System.Windows.Forms.PaintEventArgs(g, e.ClipRectangle));
 					e.Graphics.DrawImage(OffScreenBitmap, 0, 0);
+					g.Dispose();
 					return;
 				}
 
@@ -1017,6 +1023,7 @@ namespace FenbeRex.Gps.Controls
 				}
 				this.OnPaintAdornments(new System.Windows.Forms.PaintEventArgs(g, e.ClipRectangle));
 				e.Graphics.DrawImage(OffScreenBitmap, 0, 0);
+				g.Dispose();
 			}
 			catch (Exception oError)
 			{

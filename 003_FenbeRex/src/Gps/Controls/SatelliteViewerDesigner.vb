@@ -277,6 +277,8 @@ Namespace FenbeRex.Gps.Controls
                                 .DrawRectangle(SatellitePen, SatelliteCenterX - SatelliteSignalStrengthWidth, SatelliteCenterY - SatelliteDiameterY / 2!, SatelliteSignalStrengthWidth / 2!, SatelliteDiameterY)
                                 .DrawRectangle(SatellitePen, SatelliteCenterX + SatelliteSignalStrengthWidth / 2!, SatelliteCenterY - SatelliteDiameterY / 2!, SatelliteSignalStrengthWidth / 2!, SatelliteDiameterY)
                             End With
+                            SatelliteBrush.Dispose()
+                            SatellitePen.Dispose()
 
                             'Draw PRC
                             If pSatelliteViewer.IsSatellitePrcVisible Then
