@@ -4,7 +4,8 @@ set -e
 cd "$(dirname "$0")"
 make -s -C stubs/coredll
 export LD_LIBRARY_PATH="$PWD/stubs/coredll${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
-# Mono's registry: every Receiver writes the detected-devices key there.
+# Mono's machine registry (the trial's records) for this run; the detected-devices key goes to
+# the user's registry below ~/.mono.
 export MONO_REGISTRY_PATH="${MONO_REGISTRY_PATH:-$(mktemp -d)}"
 dotnet build FenbeRex.sln
 xvfb-run -a dotnet test FenbeRex.sln --no-build

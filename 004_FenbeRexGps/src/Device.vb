@@ -300,7 +300,8 @@ Public NotInheritable Class Device
 
     ''' <summary>
     ''' Strips "Software", "Version" and the known software version from the reported name, and
-    ''' then drops a trailing "0" together with the character before it. Example: "GPS 12
+    ''' where the version was there, then drops a trailing "0" together with the character before
+    ''' it, so a name such as "GPSMAP 60" with no version text keeps its digits. Example: "GPS 12
     ''' Software Version 4.60" with SoftwareVersion "4.6" becomes "GPS 12   0", then "GPS 12  ",
     ''' and after trimming "GPS 12". ProductNameChanged is raised only when the trimmed result
     ''' differs from the current name.
@@ -312,7 +313,7 @@ Public NotInheritable Class Device
         ' In Visual Basic, comparing Nothing with "" is true, so a version that was never set
         ' skips the stripping entirely. Set the version before the name if it should be
         ' removed.
-        If SoftwareVersion <> "" Then
+        If SoftwareVersion <> "" AndAlso value.Contains(SoftwareVersion) Then
             value = value.Replace(SoftwareVersion, "")
             ' This trims two characters: the "0" and the separator in front of it. The
             ' remaining value must therefore be at least two characters long.
@@ -653,9 +654,9 @@ Public NotInheritable Class Device
         ' Every format that has display modes shares the WaypointSymbolDisplayMode103 names.
         Select Case Me.WaypointType
             Case FenbeRex.Gps.WaypointType.Garmin107, FenbeRex.Gps.WaypointType.Garmin108, FenbeRex.Gps.WaypointType.Garmin109, _
-                 FenbeRex.Gps.WaypointType.Garmin155, FenbeRex.Gps.WaypointType.Garmin103
+                 FenbeRex.Gps.WaypointType.Garmin155, FenbeRex.Gps.WaypointType.Garmin103, FenbeRex.Gps.WaypointType.Garmin104
                 Return GetNames(GetType(WaypointSymbolDisplayMode103))
-            Case FenbeRex.Gps.WaypointType.Garmin100, FenbeRex.Gps.WaypointType.Garmin101, FenbeRex.Gps.WaypointType.Garmin102, FenbeRex.Gps.WaypointType.Garmin104, _
+            Case FenbeRex.Gps.WaypointType.Garmin100, FenbeRex.Gps.WaypointType.Garmin101, FenbeRex.Gps.WaypointType.Garmin102, _
                   FenbeRex.Gps.WaypointType.Garmin105, FenbeRex.Gps.WaypointType.Garmin106, FenbeRex.Gps.WaypointType.Garmin150, FenbeRex.Gps.WaypointType.Garmin151, _
                   FenbeRex.Gps.WaypointType.Garmin152, FenbeRex.Gps.WaypointType.Garmin154
                 Dim colorNames(0) As String
@@ -675,8 +676,8 @@ Public NotInheritable Class Device
     ''' device.
     '''</remarks>
     Public Function GetSymbols() As String()
-        ' Any format not named in these cases falls through to "(Unknown)", even when it has
-        ' been identified.
+        ' A format not named in these cases, that is one not yet identified, falls through to
+        ' "(Unknown)".
         Select Case Me.WaypointType
             Case FenbeRex.Gps.WaypointType.Garmin151, FenbeRex.Gps.WaypointType.Garmin150, FenbeRex.Gps.WaypointType.Garmin100, FenbeRex.Gps.WaypointType.Garmin152
                 Dim colorNames(0) As String
@@ -684,10 +685,11 @@ Public NotInheritable Class Device
                 Return colorNames
             Case FenbeRex.Gps.WaypointType.Garmin101
                 Return GetNames(GetType(WaypointSymbolGarmin8Bit))
-            Case FenbeRex.Gps.WaypointType.Garmin103
+            Case FenbeRex.Gps.WaypointType.Garmin103, FenbeRex.Gps.WaypointType.Garmin107
                 Return GetNames(GetType(WaypointSymbolGarmin103))
             Case FenbeRex.Gps.WaypointType.Garmin102, FenbeRex.Gps.WaypointType.Garmin104, FenbeRex.Gps.WaypointType.Garmin105, _
-                 FenbeRex.Gps.WaypointType.Garmin106, FenbeRex.Gps.WaypointType.Garmin108
+                 FenbeRex.Gps.WaypointType.Garmin106, FenbeRex.Gps.WaypointType.Garmin108, FenbeRex.Gps.WaypointType.Garmin109, _
+                 FenbeRex.Gps.WaypointType.Garmin154, FenbeRex.Gps.WaypointType.Garmin155
                 Return GetNames(GetType(WaypointSymbolGarmin16Bit))
             Case Else
                 Dim colorNames(0) As String

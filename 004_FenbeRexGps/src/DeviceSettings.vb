@@ -145,8 +145,8 @@ Public Class DeviceSettings
     Public Overrides Function ToString() As String
         ' Produces the comma-separated form Parse reads back, such as "COM1,4800,8,N,1"; the
         ' parity is written as the first letter of its name, which is the letter Parse
-        ' matches.
-        Return Me.ComPort.ToString & "," & Me.BaudRate & "," & DataBits & "," & Me.Parity.ToString.Substring(0, 1) & "," & StopBits
+        ' matches, and one and a half stop bits as "1.5".
+        Return Me.ComPort.ToString & "," & Me.BaudRate & "," & DataBits & "," & Me.Parity.ToString.Substring(0, 1) & "," & If(StopBits = StopBit.Bit1Point5, "1.5", CInt(StopBits).ToString)
     End Function
 
     ''' <summary>
@@ -182,14 +182,16 @@ Public Class DeviceSettings
                     ' Tokens matching no case are skipped silently; a string with no
                     ' recognized tokens yields the default settings rather than Nothing.
                     Select Case item.Trim
-                        Case "110", "300", "600", "1200", "2400", "4800", "9600", "19200", "38400", "56000", "56700", "115200", "128000", "256000"
+                        Case "110", "300", "600", "1200", "2400", "4800", "9600", "14400", "19200", "38400", "56000", "57600", "115200", "128000", "256000"
                             baudRateValue = CInt(item)
                         ' Data-bit values 6 to 8 never overlap the stop-bit values 1, 2 and
                         ' 1.5, so a bare number is unambiguous.
                         Case "6", "7", "8"
                             dataBitValue = CInt(item)
-                        Case "1", "2", "1.5"
-                            stopBits = CDbl(item)
+                        Case "1", "2"
+                            stopBits = CInt(item)
+                        Case "1.5"
+                            stopBits = StopBit.Bit1Point5
                         Case "E"
                             parityValue = Parity.Even
                         Case "M"

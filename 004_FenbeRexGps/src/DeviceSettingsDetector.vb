@@ -45,17 +45,17 @@ Public Class DeviceSettingsDetector
     ''' </summary>
     Private pMillisecondsTimeout As Integer = 5000
     ''' <summary>
-    ''' Opened writable; it is Nothing when the key does not exist yet, and the constructor
-    ''' creates it then.
+    ''' Opened writable in the user's hive, which needs no administrator rights; it is Nothing
+    ''' when the key does not exist yet, and the constructor creates it then.
     ''' </summary>
-    Private DeviceSettingsKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\FenbeRex Software\GPS.NET\Detected Devices", True)
+    Private DeviceSettingsKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\FenbeRex Software\GPS.NET\Detected Devices", True)
 
 #End Region
 
 #Region " Constructor "
 
     Public Sub New()
-        If DeviceSettingsKey Is Nothing Then DeviceSettingsKey = Registry.LocalMachine.CreateSubKey("Software\FenbeRex Software\GPS.NET\Detected Devices")
+        If DeviceSettingsKey Is Nothing Then DeviceSettingsKey = Registry.CurrentUser.CreateSubKey("Software\FenbeRex Software\GPS.NET\Detected Devices")
     End Sub
 
 #End Region
@@ -371,6 +371,7 @@ Public Class DeviceSettingsDetector
             Dim isLicenseValid As Boolean = Receiver.IsLicenseValid
             pItems = New Collection
             Me.IsDeviceDiscovered = False
+            Me.IsDetectionInProgress = True
 
             RaiseEvent DeviceDetectionStarted(Me, EventArgs.Empty)
 
@@ -400,7 +401,7 @@ DetectDevice:
                     ' Ports with a Widcomm Bluetooth AutoConnect entry are probed first. The
                     ' key name is the port's integer value padded to four digits, so 5 becomes
                     ' "0005".
-                    Dim portKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Widcomm\BtConfig\AutoConnect\" & CType(port, Integer).ToString.PadLeft(4, "0"c), True)
+                    Dim portKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Widcomm\BtConfig\AutoConnect\" & CType(port, Integer).ToString.PadLeft(4, "0"c))
                     If portKey Is Nothing = False Then
                         portKey.Close()
                         If DetectDevice(port) = DeviceType.GpsDevice Then Exit Sub
@@ -422,7 +423,7 @@ DetectDevice:
             End If
 
             ' Not reached when a receiver is found, because each Exit Sub above skips these
-            ' flags.
+            ' lines; the Finally block below ends IsDetectionInProgress on every exit.
             Me.IsDetectionInProgress = False
             Me.IsDetectionCompleted = True
         Catch ex As Exception
@@ -430,6 +431,7 @@ DetectDevice:
         Finally
             ' This event is raised on every exit, including reuse of cached results and
             ' exceptions, so it can occur without a preceding DeviceDetectionStarted.
+            Me.IsDetectionInProgress = False
             RaiseEvent DeviceDetectionCompleted(Me, EventArgs.Empty)
         End Try
     End Sub

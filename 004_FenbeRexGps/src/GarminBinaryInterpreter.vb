@@ -145,7 +145,8 @@ Friend Class GarminBinaryInterpreter
     End Sub
 
     ''' <summary>
-    ''' Starts the polling thread and returns without blocking the caller.
+    ''' Starts the polling thread and blocks until it ends or the timeout passes; a timeout
+    ''' clears IsWaitingForResponse, which ends the poll.
     ''' </summary>
     Friend Function WaitForResponse(ByVal millisecondsTimeout As Integer) As Boolean
         If IsWaitingForResponse Then
@@ -153,6 +154,7 @@ Friend Class GarminBinaryInterpreter
                 WaitForResponseThread = New Thread(New ThreadStart(AddressOf MonitorWaitForResponse))
                 With WaitForResponseThread
                     .Start()
+                    If Not .Join(millisecondsTimeout) Then IsWaitingForResponse = False
                 End With
             Catch ex As Exception
                 Throw New GpsException("Error while starting a thread which waits for a response from a Garmin® device.", ex)
@@ -260,10 +262,10 @@ Friend Class GarminBinaryInterpreter
     End Function
 
     Friend Function SendAndWait(ByVal data() As Byte, ByVal millisecondsTimeout As Integer) As Boolean
-        Receiver.Device.Send(data)
-        ' IsWaitingForResponse is set after Send returns, and ParsePacket clears it when an
-        ' ACK or NACK arrives.
+        ' IsWaitingForResponse is set before Send, so an ACK or NACK that arrives at once still
+        ' clears it; ParsePacket clears it when one arrives.
         IsWaitingForResponse = True
+        Receiver.Device.Send(data)
         WaitForResponse(millisecondsTimeout)
         Return IsAcknowledgementReceived
     End Function
@@ -740,6 +742,7 @@ Friend Class GarminBinaryInterpreter
                         Case "D105"
                             .SetWaypointType(WaypointType.Garmin105)
                         Case "D106"
+                            .SetWaypointType(WaypointType.Garmin106)
                         Case "D107"
                             .SetWaypointType(WaypointType.Garmin107)
                         Case "D108"
@@ -1156,8 +1159,9 @@ Friend Class GarminBinaryInterpreter
             Dim item As Waypoint
             Dim location As Position
             ' Like D105 and D108, the offset is passed as an expression, so index is not moved
-            ' by this read.
-            item = Receiver.Waypoints.GetExistingOrNewItem(GetString(data, index + 12))
+            ' by this read. The name follows the class, 13-byte subclass, position and symbol:
+            ' 1 + 13 + 8 + 2 = 24 bytes.
+            item = Receiver.Waypoints.GetExistingOrNewItem(GetString(data, index + 24))
             With item
                 .SetGarminD106Class(GetByte(data, index))
                 .SubClass = GetBytes(data, index, 13)
@@ -1247,7 +1251,8 @@ Friend Class GarminBinaryInterpreter
             Dim index As Integer = 3
             Dim item As Waypoint
             Dim location As Position
-            item = Receiver.Waypoints.GetExistingOrNewItem(GetString(data, index + 48))
+            ' The name follows 48 bytes of fields laid out as in D108 and a 4-byte time estimate.
+            item = Receiver.Waypoints.GetExistingOrNewItem(GetString(data, index + 52))
             With item
                 GetByte(data, index)
                 .SetGarminD108Class(GetByte(data, index))
@@ -1664,7 +1669,9 @@ Friend Class GarminBinaryInterpreter
 
                 If n = j + 1 Then   'No double DLEs
                 Else   'Double DLE
-                    While n = j + 1 And n <> -1   'Find first instance where it's not a double DLE
+                    While n <> j + 1 And n <> -1   'Find the first DLE that is followed by ETX
+                        ' A doubled DLE stands for one data byte, so the search goes on after it.
+                        If data(j + 1) = DLE Then j += 1
                         j = IndexOf(data, j + 1, DLE)  'Look for start of packet
                         If j = -1 Then Exit While
                         n = IndexOf(data, j, ETX)  'Look for end of packet

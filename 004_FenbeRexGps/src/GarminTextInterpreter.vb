@@ -75,12 +75,12 @@ Friend Class GarminTextInterpreter
                 ' Latitude "4512345" gives 45 degrees, with minute digits "12" and "345"
                 ' joined by a decimal separator. Longitude uses 3 degree digits.
                 LatDegrees = Convert.ToInt32(LatString.Substring(0, 2), CultureInfo.InvariantCulture)
-                LatMinutes = Convert.ToDouble(LatString.Substring(2, 2) & CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & LatString.Substring(4), CultureInfo.InvariantCulture)
+                LatMinutes = Convert.ToDouble(LatString.Substring(2, 2) & CultureInfo.InvariantCulture.NumberFormat.NumberDecimalSeparator & LatString.Substring(4), CultureInfo.InvariantCulture)
                 LonDegrees = Convert.ToInt32(LonString.Substring(0, 3), CultureInfo.InvariantCulture)
-                LonMinutes = Convert.ToDouble(LonString.Substring(3, 2) & CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & LonString.Substring(5), CultureInfo.InvariantCulture)
+                LonMinutes = Convert.ToDouble(LonString.Substring(3, 2) & CultureInfo.InvariantCulture.NumberFormat.NumberDecimalSeparator & LonString.Substring(5), CultureInfo.InvariantCulture)
                 ' Latitude and Longitude are built from text such as degrees, "°", minutes,
-                ' "'", direction.
-                RaiseEvent PositionReceived(Me, New PositionEventArgs(New Position(New Latitude(LatDegrees & "°" & LatMinutes & "'" & LatDirection), New Longitude(LonDegrees & "°" & LonMinutes & "'" & LonDirection))))
+                ' "'", direction, with the "." that their parsing takes for decimals.
+                RaiseEvent PositionReceived(Me, New PositionEventArgs(New Position(New Latitude(LatDegrees & "°" & LatMinutes.ToString(CultureInfo.InvariantCulture) & "'" & LatDirection), New Longitude(LonDegrees & "°" & LonMinutes.ToString(CultureInfo.InvariantCulture) & "'" & LonDirection))))
             Catch ex As Exception
                 RaiseEvent ParsingErrorOccurred(Me, New ParsingErrorEventArgs(New ParsingException("Invalid or corrupt Garmin position information was received.", ex, sentence)))
             End Try

@@ -224,9 +224,9 @@ Public Class Latitude
         value = value Mod 360
         ' Both ends pass unchanged, so Minimum and Maximum keep -90 and 90.
         If value <= 90.0# And value >= -90.0# Then Return value
-        ' Counts half-turns. CInt rounds to the nearest integer before the integer division, so
-        ' 200 gives 1 and -100 gives 0.
-        Dim multiplier As Integer = CInt(value) \ 180
+        ' Counts half-turns. Fix drops the fraction before the integer division, so 200 gives 1,
+        ' 359.7 gives 1 (not 2) and -100 gives 0.
+        Dim multiplier As Integer = CInt(Fix(value)) \ 180
 
         ' 200 becomes 20 and 300 becomes 120. Values between 90 and 180 are left for the
         ' reflection below.
@@ -397,6 +397,7 @@ Public Class Latitude
             Return lHemisphere
         End Get
         Set(ByVal Value As LatitudeHemisphere)
+            If IsImmutable Then Throw New ImmutableObjectException()
             ' The field is written before DecimalDegrees because assigning an unchanged value
             ' exits early. At 0 degrees, setting South therefore still records South while the
             ' value stays 0.

@@ -460,6 +460,7 @@ Public Class Longitude : Inherits Angle
 
         End Get
         Set(ByVal Value As LongitudeHemisphere)
+            If IsImmutable Then Throw New ImmutableObjectException()
             ' The field is stored before DecimalDegrees is rewritten because the
             ' DecimalDegrees setter exits without touching the hemisphere when the value does
             ' not change. For example, setting West on 0 leaves 0 with West. Values other than
@@ -559,6 +560,10 @@ Public Class Longitude : Inherits Angle
                         loc.Hours = CInt(pieces(0).Substring(0, 3))
                         loc.Minutes = CInt(pieces(0).Substring(3, 2))
                         loc.Seconds = CDbl(Receiver.ToLocalCulture(pieces(0).Substring(5, 2)))
+                    ElseIf pieces(0).IndexOf(".") = 5 Then
+                        ' Five digits before the point are packed dddmm.mmmm: "10414.0580" is 104° 14.058'.
+                        loc.Hours = CInt(pieces(0).Substring(0, 3))
+                        loc.DecimalMinutes = CDbl(Receiver.ToLocalCulture(pieces(0).Substring(3)))
                     Else
                         loc.DecimalDegrees = CDbl(Receiver.ToLocalCulture(pieces(0)))
                     End If

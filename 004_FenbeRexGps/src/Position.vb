@@ -1154,7 +1154,7 @@ Public Class Position : Implements IFormattable
     ''' <param name="format">The format.</param>
     ''' <remarks></remarks>
     Public Overloads Function ToString(ByVal format As String) As String
-        Return ToString(format, CultureInfo.CurrentUICulture)
+        Return ToString(format, CultureInfo.CurrentCulture)
     End Function
 
     ''' <summary>
@@ -1164,11 +1164,12 @@ Public Class Position : Implements IFormattable
     ''' <param name="formatProvider">The UI culture.</param>
     ''' <remarks></remarks>
     Public Overloads Function ToString(ByVal format As String, ByVal formatProvider As IFormatProvider) As String Implements IFormattable.ToString
-        ' Both coordinates are formatted with InvariantCulture. Only the joining character
-        ' comes from CurrentCulture, namely its number group separator.
+        ' Both coordinates are formatted with InvariantCulture, which Parse reads in any culture.
+        ' The joining character is the list separator Parse splits on, that of the given culture
+        ' (CurrentCulture when none is given).
         ' String.Format passes Nothing for "{0}", which means the general format.
         If format Is Nothing Then format = "g"
-        Return Me.Latitude.ToString(format, CultureInfo.InvariantCulture) & CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator & Me.Longitude.ToString(format, CultureInfo.InvariantCulture)
+        Return Me.Latitude.ToString(format, CultureInfo.InvariantCulture) & If(TryCast(formatProvider, CultureInfo), CultureInfo.CurrentCulture).TextInfo.ListSeparator & Me.Longitude.ToString(format, CultureInfo.InvariantCulture)
     End Function
 
 #End Region

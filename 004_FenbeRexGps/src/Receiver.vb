@@ -40,6 +40,11 @@ Public NotInheritable Class Receiver
 
   Private bIsParsing As Boolean
   Private UnprocessedBuffer() As Byte
+  ''' <summary>
+  ''' Held while UnprocessedBuffer is resized, so the parse thread's trim and the device thread's
+  ''' append cannot interleave.
+  ''' </summary>
+  Private ReadOnly UnprocessedBufferLock As New Object
   Private pBufferPosition As Integer
 
   Private bEnabled As Boolean
@@ -415,22 +420,24 @@ Public NotInheritable Class Receiver
     Do While bIsParsing
       Try
         pBufferPosition = Parse()
-        If Not UnprocessedBuffer Is Nothing Then
-          ' A consumed count at or past the end drops the whole buffer, which also covers an
-          ' interpreter that reports more bytes than were present.
-          If pBufferPosition >= UnprocessedBuffer.Length Then
-            UnprocessedBuffer = Nothing
-            pBufferPosition = 0
-          ElseIf pBufferPosition > 0 Then
-            ' The copy must come before the resize because ReDim Preserve keeps the front of the
-            ' array. For example, with 500 bytes buffered and 320 consumed, bytes 320 to 499
-            ' move to 0 to 179, and the array is then cut to 180 bytes (upper bound 500 - 320 -
-            ' 1 = 179).
-            Array.Copy(UnprocessedBuffer, pBufferPosition, UnprocessedBuffer, 0, UnprocessedBuffer.Length - pBufferPosition)
-            ReDim Preserve UnprocessedBuffer(UnprocessedBuffer.Length - pBufferPosition - 1)
-            pBufferPosition = 0
+        SyncLock UnprocessedBufferLock
+          If Not UnprocessedBuffer Is Nothing Then
+            ' A consumed count at or past the end drops the whole buffer, which also covers an
+            ' interpreter that reports more bytes than were present.
+            If pBufferPosition >= UnprocessedBuffer.Length Then
+              UnprocessedBuffer = Nothing
+              pBufferPosition = 0
+            ElseIf pBufferPosition > 0 Then
+              ' The copy must come before the resize because ReDim Preserve keeps the front of the
+              ' array. For example, with 500 bytes buffered and 320 consumed, bytes 320 to 499
+              ' move to 0 to 179, and the array is then cut to 180 bytes (upper bound 500 - 320 -
+              ' 1 = 179).
+              Array.Copy(UnprocessedBuffer, pBufferPosition, UnprocessedBuffer, 0, UnprocessedBuffer.Length - pBufferPosition)
+              ReDim Preserve UnprocessedBuffer(UnprocessedBuffer.Length - pBufferPosition - 1)
+              pBufferPosition = 0
+            End If
           End If
-        End If
+        End SyncLock
       Catch ex As ParsingException
         ' Exceptions are turned into events so a bad chunk of data does not end the parsing
         ' thread. The loop carries on with the next pass.
@@ -659,12 +666,11 @@ Public NotInheritable Class Receiver
     bIsWaitingForWaypoints = value
   End Sub
   ''' <summary>
-  ''' bIsFixObtained is read before it is updated. The wait flag is therefore cleared by a call
-  ''' made while a fix is already held, not by the call that first records the fix. A lost fix
-  ''' sets it again, so a later WaitForFix waits for the fix to come back.
+  ''' Any report of a fix, the first one included, clears the wait flag. A lost fix sets it
+  ''' again, so a later WaitForFix waits for the fix to come back.
   ''' </summary>
   Friend Sub SetIsFixed(ByVal Value As Boolean)
-    If bIsFixObtained Then bIsWaitingForFix = False
+    If Value Then bIsWaitingForFix = False
     ' FixObtained and FixLost are raised only when the state actually flips. Exceptions from
     ' their handlers go back to the interpreter that reported the change.
     If bIsFixObtained = Value Then Exit Sub
@@ -905,17 +911,19 @@ Public NotInheritable Class Receiver
   Private Sub OnDataReceived(ByVal sender As Object, ByVal e As ArrayEventArgs) Handles pDevice.DataReceived
     pLastDataReceivedDate = DateTime.Now
     Dim Offset As Integer
-    If UnprocessedBuffer Is Nothing Then
-      Offset = 0
-      ReDim UnprocessedBuffer(e.Array.Length - 1)
-    Else
-      Offset = UnprocessedBuffer.Length
-      ' For example, 100 buffered bytes plus a 40-byte chunk give upper bound 139, which is 140
-      ' bytes, and the chunk is copied in at offset 100. An empty chunk yields a zero-length
-      ' array, which Parse treats as nothing to do.
-      ReDim Preserve UnprocessedBuffer(UnprocessedBuffer.Length + e.Array.Length - 1)
-    End If
-    e.Array.CopyTo(UnprocessedBuffer, Offset)
+    SyncLock UnprocessedBufferLock
+      If UnprocessedBuffer Is Nothing Then
+        Offset = 0
+        ReDim UnprocessedBuffer(e.Array.Length - 1)
+      Else
+        Offset = UnprocessedBuffer.Length
+        ' For example, 100 buffered bytes plus a 40-byte chunk give upper bound 139, which is 140
+        ' bytes, and the chunk is copied in at offset 100. An empty chunk yields a zero-length
+        ' array, which Parse treats as nothing to do.
+        ReDim Preserve UnprocessedBuffer(UnprocessedBuffer.Length + e.Array.Length - 1)
+      End If
+      e.Array.CopyTo(UnprocessedBuffer, Offset)
+    End SyncLock
   End Sub
 
   Public ReadOnly Property Device() As Device
@@ -2072,7 +2080,9 @@ Public NotInheritable Class Receiver
   ''' A data reset from the device throws away any bytes not yet parsed.
   ''' </summary>
   Private Sub OnDataReset(ByVal sender As Object, ByVal e As EventArgs) Handles pDevice.DataReset
-    UnprocessedBuffer = Nothing
+    SyncLock UnprocessedBufferLock
+      UnprocessedBuffer = Nothing
+    End SyncLock
   End Sub
   Private Sub OnBaudRateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles pDevice.BaudRateChanged
     RaiseEvent BaudRateChanged(Me, e)

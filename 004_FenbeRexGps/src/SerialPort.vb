@@ -534,13 +534,14 @@ Friend NotInheritable Class SerialPort
 
     ''' <summary>
     ''' Runs on SerialPortMonitorThread. Exceptions from a single poll are ignored so the loop
-    ''' keeps going, and the loop ends within about 300 ms after Close clears bIsPortOpen.
+    ''' keeps going, and the loop ends within about 300 ms after Close clears bIsPortOpen or
+    ''' another thread takes its place, so an Open right after a Close leaves one poller.
     ''' </summary>
     Private Sub MonitorState()
 
         Try
 
-            While bIsPortOpen
+            While bIsPortOpen And Thread.CurrentThread Is SerialPortMonitorThread
 
                 Try
                     ' Get the state of the com port
@@ -787,7 +788,8 @@ Friend NotInheritable Class SerialPort
             RaiseEvent Disconnected(Me, EventArgs.Empty)
         End If
 
-        ' The monitor thread is not joined. It notices bIsPortOpen is False on its next loop.
+        ' The monitor thread is not joined. It notices on its next loop that the port is closed
+        ' or that it is no longer SerialPortMonitorThread.
         SerialPortMonitorThread = Nothing
         ' Set the ComPort control flags to false
         bIsDTREnabled = False

@@ -35,6 +35,7 @@ Public NotInheritable Class SignalToNoiseRatio
     End Function
 
     Public Overloads Function Equals(ByVal value As SignalToNoiseRatio) As Boolean
+        If value Is Nothing Then Return False
         Return Equals(value.Value)
     End Function
 

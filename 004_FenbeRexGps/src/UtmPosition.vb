@@ -420,6 +420,7 @@ Public Class UtmPosition
     Set(ByVal value As Integer)
       If pZoneNumber = value Then Return
       pZoneNumber = value
+      pZone = pZoneNumber & pZoneLetter.ToString
     End Set
   End Property
   ''' <summary>
@@ -462,7 +463,8 @@ Public Class UtmPosition
       Next
       ZoneNumberAsString = sb.ToString
       If ZoneNumberAsString = "" And ZoneLetterId = "" Then Throw New ArgumentException("No zone number could be extracted during parsing.  A UtmPosition cannot be created.")
-      ZoneNumberId = CInt(ZoneNumberAsString)
+      ' A letter alone, as from a UtmZone, leaves the zone number 0.
+      If ZoneNumberAsString <> "" Then ZoneNumberId = CInt(ZoneNumberAsString)
       tmpString = ZoneLetterId
       Select Case tmpString
         Case "C" : pZoneLetter = UtmZone.C
@@ -506,6 +508,7 @@ Public Class UtmPosition
     Set(ByVal value As UtmZone)
       If pZoneLetter = value Then Return
       pZoneLetter = value
+      pZone = pZoneNumber & pZoneLetter.ToString
     End Set
   End Property
 
@@ -684,7 +687,8 @@ Public Class UtmPosition
   ''' <param name="northing">The northing.</param>
   ''' <param name="precision">The precision.</param>
   Public Overloads Function Equals(ByVal zoneLetter As UtmZone, ByVal easting As Double, ByVal northing As Double, ByVal precision As Integer) As Boolean
-    Return Me.Equals(New UtmPosition(zoneLetter, easting, northing), precision)
+    ' A letter names no zone number, so this position's own is taken.
+    Return Me.Equals(New UtmPosition(Me.ZoneNumber & zoneLetter.ToString, easting, northing), precision)
   End Function
   ''' <summary>
   ''' Determines whether the UTM position equals another position.
@@ -692,7 +696,7 @@ Public Class UtmPosition
   ''' <param name="value">The value to compare against.</param>
   Public Overloads Function Equals(ByVal value As UtmPosition) As Boolean
     ' Northing and easting are compared to 4 through Distance.Equals.
-    Return (Me.ZoneLetter = value.ZoneLetter) And (Me.Northing.Equals(value.Northing, 4)) And (Me.Easting.Equals(value.Easting, 4))
+    Return (Me.ZoneNumber = value.ZoneNumber) And (Me.ZoneLetter = value.ZoneLetter) And (Me.Northing.Equals(value.Northing, 4)) And (Me.Easting.Equals(value.Easting, 4))
   End Function
   ''' <summary>
   ''' Determines whether the UTM position equals another position.
@@ -700,7 +704,7 @@ Public Class UtmPosition
   ''' <param name="value">The value to compare against.</param>
   ''' <param name="precision">The precision.</param>
   Public Overloads Function Equals(ByVal value As UtmPosition, ByVal precision As Integer) As Boolean
-    Return (Me.ZoneLetter = value.ZoneLetter) And (Me.Northing.Equals(value.Northing, precision)) And (Me.Easting.Equals(value.Easting, precision))
+    Return (Me.ZoneNumber = value.ZoneNumber) And (Me.ZoneLetter = value.ZoneLetter) And (Me.Northing.Equals(value.Northing, precision)) And (Me.Easting.Equals(value.Easting, precision))
   End Function
   ''' <summary>
   ''' Determines whether the UTM position equals another position.
@@ -723,7 +727,7 @@ Public Class UtmPosition
   ''' <param name="value">The UTM position.</param>
   ''' <remarks>
   ''' The original structure separator must be used for parsing.  In other words, if the original string was created with a #yourDecimalSeparator# (#zone# #easting# #northing#, then you have to parse using that same decimal separator.
-  ''' This does not apply to the original ToString() values formatted for the GeneralFormat strings; these are alreay hard-coded to "." and they will properly convert.
+  ''' ToString() writes the general format with the current culture's decimal separator, so its text parses back in the same culture.
   ''' It is recommended that you inspect all user input values and convert to specific cultures if necessary before attempting a Parse.
   ''' </remarks>
   Public Shared Function Parse(ByVal value As String) As UtmPosition
@@ -757,10 +761,11 @@ Public Class UtmPosition
       Dim EastingFlag As Boolean = False 'here we use the position of the E or N to track which value is easting or northing so we can handle order
       Dim Easting As New Distance(0, DistanceUnit.Meters)
       Dim Northing As New Distance(0, DistanceUnit.Meters)
-      ' Commas become spaces, so they act as word separators. Double spaces are collapsed once
+      ' Commas become spaces, so they act as word separators, except where the culture writes
+      ' its decimal point as a comma, as ToString does there. Double spaces are collapsed once
       ' before the split below. A metre "M" is dropped from the coordinates below, because M is
       ' also a zone letter.
-      value = value.ToUpper(CultureInfo.InvariantCulture).Replace(",", " ").Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim
+      value = value.ToUpper(CultureInfo.InvariantCulture).Replace(",", If(CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator = ",", ",", " ")).Replace("METERS", "").Replace("METRES", "").Replace("ZONE", "").Replace("  ", " ").Trim
       'a letter standing alone joins the word after it (S 12 gives S12, E 521232 gives E521232); a letter ending a word (32U) stays apart
       value = System.Text.RegularExpressions.Regex.Replace(value, "(^| )([A-Z]) ", "$1$2")
       'should be down to the zone letter, zone number and actual sexagesimal pieces
@@ -846,7 +851,7 @@ Public Class UtmPosition
   ''' </summary>
   ''' <param name="format">The format string.</param>
   Public Overloads Function ToString(ByVal format As String) As String
-    Return ToString(format, CultureInfo.CurrentUICulture)
+    Return ToString(format, CultureInfo.CurrentCulture)
   End Function
   ''' <summary>
   ''' Converts the value of this instance to its equivalent string representation using the specified format and culture-specific format information.
@@ -873,9 +878,9 @@ Public Class UtmPosition
       ' String.Format passes Nothing for "{0}", which means the general format.
       If format Is Nothing Then format = "g"
       format = format.ToUpper(CultureInfo.InvariantCulture).Trim
-      ' "G" expands using CurrentCulture's decimal separator, and the numbers below are also
-      ' formatted with CurrentCulture, whatever formatProvider is passed.
-      If format = "G" Then format = "ZZZ EEEEEE" & CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "EEE NNNNNN" & CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator & "NNN"
+      ' In a numeric format "." is the decimal point, which formatProvider (or CurrentCulture
+      ' when it is Nothing) writes with its own decimal separator.
+      If format = "G" Then format = "ZZZ EEEEEE.EEE NNNNNN.NNN"
       ' Easting and northing are replaced before the zone. A zone such as "32N" or "31E"
       ' inserted first would otherwise be caught as a northing or easting directive.
       intIndex = format.IndexOf("E")
@@ -887,14 +892,14 @@ Public Class UtmPosition
         strReplaceDirective = strFindDirective.Replace("E", "0")
         ' For example, an easting of 521232.87 with the directive "EEEEEE.EEE" becomes the
         ' format "000000.000", giving "521232.870".
-        format = format.Replace(strFindDirective, Me.Easting.ToMeters.Value.ToString(strReplaceDirective, CultureInfo.CurrentCulture))
+        format = format.Replace(strFindDirective, Me.Easting.ToMeters.Value.ToString(strReplaceDirective, formatProvider))
       End If
       intIndex = format.IndexOf("N")
       If intIndex > -1 Then 'northing
         intLastIndex = format.LastIndexOf("N")
         strFindDirective = format.Substring(intIndex, intLastIndex - intIndex + 1)
         strReplaceDirective = strFindDirective.Replace("N", "0")
-        format = format.Replace(strFindDirective, Me.Northing.ToMeters.Value.ToString(strReplaceDirective, CultureInfo.CurrentCulture))
+        format = format.Replace(strFindDirective, Me.Northing.ToMeters.Value.ToString(strReplaceDirective, formatProvider))
       End If
       intIndex = format.IndexOf("Z")
       If intIndex > -1 Then 'we have zone information

@@ -126,6 +126,16 @@ Public Class DeviceTests
         End Using
     End Sub
 
+    ' The detector keeps each device's settings as this text and reads them back with Parse.
+    <Fact>
+    Public Sub SettingsTextParsesBackToTheSameSettings()
+        Dim settings As DeviceSettings = DeviceSettings.Parse("COM2,57600,7,E,1.5")
+        Assert.Equal(BaudRate.Baud57600, settings.BaudRate)
+        Assert.Equal(StopBit.Bit1Point5, settings.StopBits)
+        Assert.Equal("COM2,57600,7,E,1.5", settings.ToString())
+        Assert.Equal(BaudRate.Baud14400, DeviceSettings.Parse(New DeviceSettings(ComPort.COM1, BaudRate.Baud14400).ToString()).BaudRate)
+    End Sub
+
 #Disable Warning BC40000 ' GetAvailableComPorts is obsolete
     <Fact>
     Public Sub AvailableComPortsAreThoseWithALine()

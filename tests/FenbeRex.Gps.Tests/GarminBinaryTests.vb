@@ -167,6 +167,58 @@ Public Class GarminBinaryTests
         Assert.Equal(0, changes)
     End Sub
 
+    ''' <summary>A Receiver whose unit has sent a Protocol_Array of L001, A010, A100 and waypoint format D(format).</summary>
+    Private Shared Function ReceiverOfWaypointFormat(ByVal format As Integer) As Receiver
+        Dim gps As New Receiver()
+        Dim L As Byte = AscW("L"c), A As Byte = AscW("A"c), D As Byte = AscW("D"c)
+        DirectCast(gps.GarminBinaryInterpreter, IGpsDataInterpreter).Parse(Frame(&HFD, New Byte() {L, 1, 0, A, 10, 0, A, 100, 0, D, CByte(format), 0}), False)
+        Return gps
+    End Function
+
+    <Fact>
+    Public Sub WaypointFormatOfTheProtocolArrayDecidesNamesSymbolsAndDisplayModes()
+        ' D106: class, 13-byte subclass, position (45 N, 90 E in semicircles), symbol, name, link.
+        Dim d106 As New List(Of Byte)(New Byte(13) {})
+        d106.AddRange(New Byte() {0, 0, 0, &H20, 0, 0, 0, &H40, 8, 0})
+        d106.AddRange(System.Text.Encoding.ASCII.GetBytes("CAMP" & vbNullChar & vbNullChar))
+        Dim gps As Receiver = ReceiverOfWaypointFormat(106)
+        Assert.Equal(WaypointType.Garmin106, gps.Device.WaypointType)
+        DirectCast(gps.GarminBinaryInterpreter, IGpsDataInterpreter).Parse(Frame(&H23, d106.ToArray()), False)
+        Assert.Equal(45.0, gps.Waypoints("CAMP").Latitude.DecimalDegrees, 6)
+        Assert.Equal(90.0, gps.Waypoints("CAMP").Longitude.DecimalDegrees, 6)
+        ' D109: type, class, colour and display, attributes, symbol, 18-byte subclass, position,
+        ' altitude, depth, proximity, state, country, time estimate, then name and comment.
+        Dim d109 As New List(Of Byte) From {1, 0, &H1F, &H70, 8, 0}
+        d109.AddRange(New Byte(17) {})
+        d109.AddRange(New Byte() {0, 0, 0, &H20, 0, 0, 0, &H40})
+        d109.AddRange(New Byte(15) {})
+        d109.AddRange(New Byte() {&HFF, &HFF, &HFF, &HFF})
+        d109.AddRange(System.Text.Encoding.ASCII.GetBytes("PEAK" & vbNullChar & "Summit" & New String(vbNullChar, 5)))
+        gps = ReceiverOfWaypointFormat(109)
+        DirectCast(gps.GarminBinaryInterpreter, IGpsDataInterpreter).Parse(Frame(&H23, d109.ToArray()), False)
+        Assert.Equal("Summit", gps.Waypoints("PEAK").Description)
+        ' Symbols: D107 takes the D103 set; D109, D154 and D155 the 16-bit set.
+        Assert.Contains("Dot", ReceiverOfWaypointFormat(107).Device.GetSymbols())
+        For Each format As Integer In New Integer() {109, 154, 155}
+            Assert.Contains("WaypointDot", ReceiverOfWaypointFormat(format).Device.GetSymbols())
+        Next
+        ' D104 has display modes, coded into the D103 names.
+        Assert.Equal(New String() {"SymbolAndName", "SymbolOnly", "SymbolAndComment"}, ReceiverOfWaypointFormat(104).Device.GetDisplayModes())
+    End Sub
+
+    <Fact>
+    Public Sub ProductDataWithAStuffedDleGivesTheUnitsNameAndVersion()
+        ' Product id 0x0310 (its 0x10 doubled on the line, then 0x03), version 4.60, "GPSMAP 60".
+        Dim data As New List(Of Byte) From {&H10, &H3, &HCC, &H1}
+        data.AddRange(System.Text.Encoding.ASCII.GetBytes("GPSMAP 60" & vbNullChar))
+        Dim packet As New List(Of Byte)(Frame(&HFF, data.ToArray()))
+        packet.Insert(3, DLE)
+        Dim gps As New Receiver()
+        Assert.Equal(packet.Count, DirectCast(gps.GarminBinaryInterpreter, IGpsDataInterpreter).Parse(packet.ToArray(), False))
+        Assert.Equal("GPSMAP 60", gps.Device.Name)
+        Assert.Equal(4.6, CDbl(gps.Device.SoftwareVersion), 2)
+    End Sub
+
     <Fact>
     Public Sub PacketWithBadChecksumIsRefused()
         Using line As New SerialLine(ComPort.COM10, "garmin", "waypoints.txt"), gps As New Receiver(ComPort.COM10), host As New Host(gps)

@@ -23,6 +23,13 @@ Public Class GeodesyTests
         Assert.InRange(back.Latitude.DecimalDegrees - CnTower.Latitude.DecimalDegrees, -0.00001, 0.00001)
         Assert.InRange(back.Longitude.DecimalDegrees - CnTower.Longitude.DecimalDegrees, -0.00001, 0.00001)
         Assert.True(utm.ToPosition().Equals(CnTower, 7))
+        ' Zone 18T holds the same grid values 6° further east.
+        Assert.False(utm.Equals(New UtmPosition("18T", utm.Easting, utm.Northing)))
+        Assert.True(utm.Equals(UtmZone.T, utm.Easting.Value, utm.Northing.Value))
+        Assert.Equal(UtmZone.T, New UtmPosition(UtmZone.T, 630084, 4833438).ZoneLetter)
+        Dim moved As UtmPosition = utm.Clone()
+        moved.ZoneNumber = 18
+        Assert.Equal("18T", moved.Zone)
 
         ' Southern latitudes get the 10,000 km false northing.
         Dim south As UtmPosition = New Position(-33.8568, 151.2153).ToUtmPosition()
@@ -82,6 +89,17 @@ Public Class GeodesyTests
         Assert.Equal(500000.25, back.Easting.ToMeters().Value, 6)
         Assert.Equal(5500000.5, back.Northing.ToMeters().Value, 6)
         Assert.Equal(north.ToString(), String.Format("{0}", north))
+        ' German writes the decimal point as ",".
+        Dim german As New Globalization.CultureInfo("de-DE")
+        Assert.Equal("32U 500000,250 5500000,500", north.ToString("g", german))
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = german
+            Assert.Equal("32U 500000,250 5500000,500", north.ToString())
+            Assert.True(UtmPosition.Parse(north.ToString()).Equals(north))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
         ' Band M lies south of the equator: 1000 km short of the false northing is about 9°S.
         Dim south As UtmPosition = UtmPosition.Parse(New UtmPosition("33M", 500000, 9000000).ToString())
         Assert.Equal("33M", south.Zone)

@@ -61,8 +61,18 @@ Public Class PositionTests
         Dim meadesRanch As Position = Position.Parse("39°13'26.686""N,98°32'30.506""W")
         Assert.Equal(39.224079, meadesRanch.Latitude.DecimalDegrees, 6)
         Assert.Equal(-98.541807, meadesRanch.Longitude.DecimalDegrees, 6)
-        Assert.Equal("39°13'26.69""N,98°32'30.51""W", meadesRanch.ToString("hh°mm'ss.ss""i", Globalization.CultureInfo.InvariantCulture).Replace(Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberGroupSeparator, ","))
+        ' The coordinates stay invariant, which Parse reads; the given culture's list separator joins them.
+        Dim german As New Globalization.CultureInfo("de-DE")
+        Assert.Equal("39°13'26.69""N;98°32'30.51""W", meadesRanch.ToString("hh°mm'ss.ss""i", german))
         Assert.Equal(meadesRanch.ToString(), String.Format("{0}", meadesRanch))
+        ' German groups with "." but lists with ";", which Parse splits on.
+        Dim saved As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = german
+            Assert.True(Position.Parse(meadesRanch.ToString()).Equals(meadesRanch, 6))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
         Assert.Throws(Of GpsException)(Function() Position.Parse("39.2N"))
     End Sub
 

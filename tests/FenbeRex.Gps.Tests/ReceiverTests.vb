@@ -20,6 +20,15 @@ Public Class ReceiverTests
         Assert.Equal(13.0973, Receiver.Speed.ToMetersPerSecond().Value, 3)
         Assert.Equal(69.9047, Receiver.Bearing.DecimalDegrees, 3)
         Assert.Equal(-1.5, climb.Value, 3)
+        ' The minutes are read with a "." whatever the culture: 48°07.038' under German settings too.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            r.GarminTextInterpreter.Parse(System.Text.Encoding.ASCII.GetBytes(sentence.Replace("N4807038", "N4707038")), False)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Assert.Equal(47.1173, Receiver.Position.Latitude.DecimalDegrees, 4)
     End Sub
 
     ' The waits' polling loops run only while Enabled, which only Start sets after the licence
@@ -39,6 +48,9 @@ Public Class ReceiverTests
         NmeaInterpreterTests.Feed(r, "$GPGGA,101531.00,3352.2740,S,15112.4620,W,0,00,,,M,,M,,*7B" & vbCrLf)
         Assert.False(r.IsFixObtained)
         Assert.True(r.IsWaitingForFix)
+        ' The first report of the regained fix ends the wait.
+        NmeaInterpreterTests.Feed(r, "$GPGGA,101530.00,3352.2740,S,15112.4620,W,1,07,1.3,85.2,M,22.1,M,,*5E" & vbCrLf)
+        Assert.False(r.IsWaitingForFix)
     End Sub
 
 End Class

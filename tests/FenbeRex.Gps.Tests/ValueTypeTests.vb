@@ -19,6 +19,8 @@ Public Class ValueTypeTests
         ' A signed degree carries its sign over the minutes and seconds.
         Assert.Equal(-(33 + 51 / 60.0 + 54 / 3600.0), Latitude.Parse("-33 51 54").DecimalDegrees, 9)
         Assert.Equal(-(104 + 14 / 60.0 + 3.48 / 3600.0), Longitude.Parse("-104 14 3.48").DecimalDegrees, 9)
+        ' The packed form is dddmm.mmmm.
+        Assert.Equal(-(104 + 14.058 / 60.0), Longitude.Parse("10414.0580 W").DecimalDegrees, 9)
         Assert.Throws(Of ArgumentException)(Function() New Latitude("98°32'30""W"))
     End Sub
 
@@ -40,6 +42,8 @@ Public Class ValueTypeTests
     Public Sub NormalizeWrapsIntoRange()
         Assert.Equal(80.0, Latitude.Normalize(100.0))
         Assert.Equal(-20.0, Latitude.Normalize(200.0))
+        ' 0.3° short of a whole turn.
+        Assert.Equal(-0.3, Latitude.Normalize(359.7), 9)
         Assert.Equal(-170.0, Longitude.Normalize(190.0))
         Assert.Equal(5.0, Longitude.Normalize(725.0))
     End Sub
@@ -55,6 +59,8 @@ Public Class ValueTypeTests
         Assert.Throws(Of ImmutableObjectException)(Sub() Azimuth.North.DecimalDegrees = 10)
         Assert.Throws(Of ImmutableObjectException)(Sub() Longitude.PrimeMeridian.DecimalDegrees = 10)
         Assert.Throws(Of ImmutableObjectException)(Sub() Latitude.NorthPole.DecimalDegrees = 10)
+        Assert.Throws(Of ImmutableObjectException)(Sub() Longitude.PrimeMeridian.Hemisphere = LongitudeHemisphere.West)
+        Assert.Throws(Of ImmutableObjectException)(Sub() Latitude.Equator.Hemisphere = LatitudeHemisphere.South)
     End Sub
 
     <Fact>
