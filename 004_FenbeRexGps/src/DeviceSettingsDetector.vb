@@ -422,9 +422,8 @@ DetectDevice:
                 If DetectDevice(ComPort.COM10) = DeviceType.GpsDevice Then Exit Sub
             End If
 
-            ' Not reached when a receiver is found, because each Exit Sub above skips these
-            ' lines; the Finally block below ends IsDetectionInProgress on every exit.
-            Me.IsDetectionInProgress = False
+            ' Not reached when a receiver is found, because each Exit Sub above skips this
+            ' flag; the Finally block below ends IsDetectionInProgress on every exit.
             Me.IsDetectionCompleted = True
         Catch ex As Exception
             Throw ex
