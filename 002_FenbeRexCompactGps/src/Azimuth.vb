@@ -205,8 +205,7 @@ Public NotInheritable Class Azimuth
             ' The fields are written directly so that DecimalDegrees is recomputed once. For
             ' example, 30.75 becomes 30 minutes and 45 seconds.
             lMinutes = IntegerPortion(Value)
-            Dim dSeconds As Double = (Value - lMinutes) * 60
-            Me.dSeconds = dSeconds
+            dSeconds = (Value - lMinutes) * 60
 
             SetDecimalDegrees()
         End Set
