@@ -242,10 +242,10 @@ Public NotInheritable Class Degree
             lIndicator = Value
             If lIndicator = FenbeRex.Compact.Gps.DegreeIndicator.South _
                     Or lIndicator = FenbeRex.Compact.Gps.DegreeIndicator.West Then
-                Me.Hours = CInt(-System.Math.Abs(Me.Hours))
+                Me.Hours = -System.Math.Abs(Me.Hours)
             ElseIf lIndicator = FenbeRex.Compact.Gps.DegreeIndicator.North _
                     Or lIndicator = FenbeRex.Compact.Gps.DegreeIndicator.East Then
-                Me.Hours = CInt(System.Math.Abs(Me.Hours))
+                Me.Hours = System.Math.Abs(Me.Hours)
             End If
         End Set
     End Property
