@@ -1044,7 +1044,7 @@ Public NotInheritable Class Receiver
     ' Markers are ordered by ProtocolMarker's own comparison. An Index of -1 means that
     ' interpreter did not recognise the data, and it is skipped.
     al.Sort()
-    Dim ProcessedBytesWaypointPosition As Integer = 0
+    Dim MaxProcessedBytesPosition As Integer = 0
     Dim ProcessedBytesPosition As Integer = 0
     For Each pm As ProtocolMarker In al
       If pm.Index > -1 Then
@@ -1060,10 +1060,10 @@ Public NotInheritable Class Receiver
         Catch ex As Exception
           Throw ex
         End Try
-        If ProcessedBytesPosition > ProcessedBytesWaypointPosition Then ProcessedBytesWaypointPosition = ProcessedBytesPosition
+        If ProcessedBytesPosition > MaxProcessedBytesPosition Then MaxProcessedBytesPosition = ProcessedBytesPosition
       End If
     Next
-    If ProcessedBytesWaypointPosition >= data.Length Then
+    If MaxProcessedBytesPosition >= data.Length Then
       Return True
     Else
       Return False
@@ -1090,7 +1090,7 @@ Public NotInheritable Class Receiver
     al.Sort()
     ' Both counters start at pBufferPosition, so an interpreter that consumes nothing does not
     ' move the result backwards.
-    Dim ProcessedBytesWaypointPosition As Integer = pBufferPosition
+    Dim MaxProcessedBytesPosition As Integer = pBufferPosition
     Dim ProcessedBytesPosition As Integer = pBufferPosition
 
     For Each pm As ProtocolMarker In al
@@ -1104,8 +1104,8 @@ Public NotInheritable Class Receiver
         Catch ex As Exception
           Throw New GpsException("An unhandled error occurred while parsing raw data.  See InnerException for details.", ex)
         End Try
-        If ProcessedBytesPosition > ProcessedBytesWaypointPosition Then
-          ProcessedBytesWaypointPosition = ProcessedBytesPosition
+        If ProcessedBytesPosition > MaxProcessedBytesPosition Then
+          MaxProcessedBytesPosition = ProcessedBytesPosition
           ' Any forward progress counts as data having arrived, which ends WaitForData.
           bIsWaitingForData = False
         End If
@@ -1118,7 +1118,7 @@ Public NotInheritable Class Receiver
     If Not UnprocessedBuffer Is Nothing AndAlso (ProcessedBytesPosition = pBufferPosition And UnprocessedBuffer.Length > 1024) Then
       Device.SwitchBaudRate()
     Else
-      Return ProcessedBytesWaypointPosition
+      Return MaxProcessedBytesPosition
     End If
     ' After a baud rate switch this returns 0, so MonitorRawData removes nothing from the
     ' buffer.
