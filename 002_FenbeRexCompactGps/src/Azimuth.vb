@@ -393,10 +393,10 @@ Public NotInheritable Class Azimuth
                     hasDecimal = True
                     ' Hours and DecimalDegrees are written through Math.Abs, so the output
                     ' never shows a sign.
-                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str).ToString)
+                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str))
                 Else
                     format = format.Replace(replaceText, _
-                        System.Math.Abs(Hours).ToString(str).ToString)
+                        System.Math.Abs(Hours).ToString(str))
                 End If
             End If
 
@@ -415,9 +415,9 @@ Public NotInheritable Class Azimuth
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str))
                 Else
-                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Minutes.ToString(str))
                 End If
             End If
 
@@ -434,9 +434,9 @@ Public NotInheritable Class Azimuth
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
                 Else
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
                 End If
             End If
 

@@ -355,10 +355,10 @@ Public NotInheritable Class Degree
 
                 If str.IndexOf(".") > -1 Then
                     hasDecimal = True
-                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str).ToString)
+                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str))
                 Else
                     format = format.Replace(replaceText, _
-                        System.Math.Abs(Hours).ToString(str).ToString)
+                        System.Math.Abs(Hours).ToString(str))
                 End If
             End If
 
@@ -377,9 +377,9 @@ Public NotInheritable Class Degree
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str))
                 Else
-                    format = format.Replace(replaceText, Me.Minutes.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Minutes.ToString(str))
                 End If
             End If
 
@@ -396,9 +396,9 @@ Public NotInheritable Class Degree
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
                 Else
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str).ToString)
+                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
                 End If
             End If
 
