@@ -755,7 +755,7 @@ Partial Public Class SatelliteViewer
             Dim Y As Single
             Dim X2 As Single
             Dim Y2 As Single
-            Dim Relativer As Double
+            Dim ArrowRotation As Double
             Dim s As Satellite
             Dim i As Integer
             Dim DrawX As Single, DrawY As Single
@@ -897,34 +897,34 @@ Partial Public Class SatelliteViewer
                     Exit Sub
                 End If
 
-                ' In RotateBearingArrow, Relativer = 180 - bearing, so the arrow points to the
-                ' bearing on a north-up chart. In RotateControlToBearing, Relativer = 180 +
+                ' In RotateBearingArrow, ArrowRotation = 180 - bearing, so the arrow points to the
+                ' bearing on a north-up chart. In RotateControlToBearing, ArrowRotation = 180 +
                 ' bearing - destination, so the arrow points to the destination relative to
                 ' travel at the top.
                 Select Case Me.lRotationMode
                     Case RotationMode.RotateBearingArrow
-                        Relativer = Rotation - Me.oBearing
+                        ArrowRotation = Rotation - Me.oBearing
                     Case RotationMode.RotateControlToBearing
-                        Relativer = Rotation - Me.oDestinationBearing
+                        ArrowRotation = Rotation - Me.oDestinationBearing
                 End Select
 
                 'draw bearing arrow
-                X = CType(Sin(Relativer * PiRadians) * (Me.pCenterX - 10), Single)
-                Y = CType(Cos(Relativer * PiRadians) * (Me.pCenterY - 10), Single)
+                X = CType(Sin(ArrowRotation * PiRadians) * (Me.pCenterX - 10), Single)
+                Y = CType(Cos(ArrowRotation * PiRadians) * (Me.pCenterY - 10), Single)
 
                 .DrawLine(Me.oBearingArrowPen, Me.pCenterX, Me.pCenterY, _
                 Me.pCenterX + X, Me.pCenterY + Y)
 
                 'draw left arrow-head
-                X2 = CType(Sin((Relativer - 3) * PiRadians) * (Me.pCenterX - 20), Single)
-                Y2 = CType(Cos((Relativer - 3) * PiRadians) * (Me.pCenterY - 20), Single)
+                X2 = CType(Sin((ArrowRotation - 3) * PiRadians) * (Me.pCenterX - 20), Single)
+                Y2 = CType(Cos((ArrowRotation - 3) * PiRadians) * (Me.pCenterY - 20), Single)
 
                 .DrawLine(Me.oBearingArrowPen, Me.pCenterX + X, _
                     Me.pCenterY + Y, Me.pCenterX + X2, Me.pCenterY + Y2)
 
                 'draw right arrow-head
-                X2 = CType(Sin((Relativer + 3) * PiRadians) * (Me.pCenterX - 20), Single)
-                Y2 = CType(Cos((Relativer + 3) * PiRadians) * (Me.pCenterY - 20), Single)
+                X2 = CType(Sin((ArrowRotation + 3) * PiRadians) * (Me.pCenterX - 20), Single)
+                Y2 = CType(Cos((ArrowRotation + 3) * PiRadians) * (Me.pCenterY - 20), Single)
 
                 .DrawLine(Me.oBearingArrowPen, Me.pCenterX + X, _
                     Me.pCenterY + Y, Me.pCenterX + X2, Me.pCenterY + Y2)
