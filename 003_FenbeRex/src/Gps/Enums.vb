@@ -1,3 +1,0 @@
-Namespace FenbeRex.GPS
-
-End Namespace
