@@ -610,15 +610,15 @@ Friend Class GarminBinaryInterpreter
     Private Function ParseDateTime(ByVal data() As Byte) As Boolean
         Try
             Dim utcDateTime As DateTime
-            Dim I, M, Y, H As Integer
-            Dim S As Byte
-            Y = data(3)
-            M = data(4)
-            I = GetInt(data, 5)
-            H = GetInt(data, 7)
-            S = data(9)
-            Dim Ms As Byte = data(10)
-            utcDateTime = New DateTime(I, Y, M, H, S, Ms)
+            Dim year, day, month, hour As Integer
+            Dim minute As Byte
+            month = data(3)
+            day = data(4)
+            year = GetInt(data, 5)
+            hour = GetInt(data, 7)
+            minute = data(9)
+            Dim second As Byte = data(10)
+            utcDateTime = New DateTime(year, month, day, hour, minute, second)
             RaiseEvent UtcDateTimeChanged(Me, New DateTimeEventArgs(utcDateTime))
             ' If the DateTime constructor rejects the fields, the catch reports a parsing
             ' error and the record is not acknowledged.
