@@ -63,7 +63,7 @@ Public Class CompactGpsTests
     Public Sub DilutionOfPrecisionIsRatedByItsValue()
         Dim dop As New DilutionOfPrecision(DilutionOfPrecisionType.Horizontal, 7)
         Assert.Equal(DilutionOfPrecisionRating.Moderate, dop.Rating)
-        Assert.Equal("7 (Moderate)", CObj(dop).ToString())
+        Assert.Equal("7 (Moderate)", dop.ToString())
     End Sub
 
 End Class
