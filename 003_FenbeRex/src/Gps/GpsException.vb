@@ -16,7 +16,7 @@ Namespace FenbeRex.GPS
     ''' <summary>
     ''' Number of decimal places a new reading must differ by before a stored value is replaced.
     ''' </summary>
-    Friend Enum HandlerFactoredPrecision
+    Friend Enum DecimalPlaces
         Thousandths = 3
     End Enum
 

@@ -66,7 +66,7 @@ Public NotInheritable Class Satellite
         With oAzimuth
             ' A change within thousandths of a degree leaves the stored azimuth as it is and
             ' raises no event.
-            If .Equals(Value, HandlerFactoredPrecision.Thousandths) Then Exit Sub
+            If .Equals(Value, DecimalPlaces.Thousandths) Then Exit Sub
             .DecimalDegrees = Value
         End With
         ' Raised after the new value is stored, so handlers reading the satellite see the updated
