@@ -953,8 +953,8 @@ Partial Public Class SatelliteViewer
                 'draw satellites
                 For Each s In Me.oReceiver.Satellites
                     i = s.Index
-                    DrawX = CType(Me.pCenterX + Me.SatelliteX(i), Single)
-                    DrawY = CType(Me.pCenterY + Me.SatelliteY(i), Single)
+                    DrawX = Me.pCenterX + Me.SatelliteX(i)
+                    DrawY = Me.pCenterY + Me.SatelliteY(i)
                     If s.Azimuth.DecimalDegrees > 0 And s.Elevation.DecimalDegrees > 0 Then
                         Dim b As Brush, p As Pen
                         ' b and p are assigned for each of the five ratings.
@@ -972,25 +972,25 @@ Partial Public Class SatelliteViewer
                                 b = Me.oGoodSignalBrush
                                 p = Me.oGoodSignalOutlinePen
                         End Select
-                        .FillEllipse(b, CType(DrawX - 5, Single), _
-                            CType(DrawY - 5, Single), _
-                            CType(10, Single), CType(10, Single))
-                        .FillRectangle(b, CType(DrawX - 10, Single), _
-                            CType(DrawY - 8, Single), _
-                            CType(5, Single), CType(16, Single))
-                        .FillRectangle(b, CType(DrawX + 5, Single), _
-                            CType(DrawY - 8, Single), _
-                            CType(5, Single), CType(16, Single))
+                        .FillEllipse(b, DrawX - 5, _
+                            DrawY - 5, _
+                            10, 10)
+                        .FillRectangle(b, DrawX - 10, _
+                            DrawY - 8, _
+                            5, 16)
+                        .FillRectangle(b, DrawX + 5, _
+                            DrawY - 8, _
+                            5, 16)
 
-                        .DrawEllipse(p, CType(DrawX - 5, Single), _
-                            CType(DrawY - 5, Single), _
-                            CType(10, Single), CType(10, Single))
-                        .DrawRectangle(p, CType(DrawX - 10, Single), _
-                            CType(DrawY - 8, Single), _
-                            CType(5, Single), CType(16, Single))
-                        .DrawRectangle(p, CType(DrawX + 5, Single), _
-                            CType(DrawY - 8, Single), _
-                            CType(5, Single), CType(16, Single))
+                        .DrawEllipse(p, DrawX - 5, _
+                            DrawY - 5, _
+                            10, 10)
+                        .DrawRectangle(p, DrawX - 10, _
+                            DrawY - 8, _
+                            5, 16)
+                        .DrawRectangle(p, DrawX + 5, _
+                            DrawY - 8, _
+                            5, 16)
 
                         If Me.IsSatellitePRCVisible Then
                             ' The PRC label is centred 16 pixels below the icon centre, just
