@@ -409,7 +409,7 @@ Public Class Position : Implements IFormattable
     ''' <remarks></remarks>
     Public Function DistanceTo(ByVal destination As Position) As Distance
         Try
-            Dim firstCurvature As Double, secondCurvature As Double, centralAngle As Double, radialDistance As Double
+            Dim semiMajorAxis As Double, semiMinorAxis As Double, centralAngle As Double, radialDistance As Double
             Dim latitudeChange As Double, longitudeChange As Double, eccentricity As Double, meanLatitude As Double
 
             Dim firstLatitude As Double = Me.Latitude.ToRadians.Value
@@ -424,30 +424,30 @@ Public Class Position : Implements IFormattable
             ' These two values act as the semi-major and semi-minor axes in kilometers, which
             ' is why the result is built in kilometers. Together they give an eccentricity of
             ' about 0.0811.
-            firstCurvature = 6378
-            secondCurvature = 6357
-            eccentricity = Math.Sqrt(1 - secondCurvature * secondCurvature / (firstCurvature * firstCurvature))
+            semiMajorAxis = 6378
+            semiMinorAxis = 6357
+            eccentricity = Math.Sqrt(1 - semiMinorAxis * semiMinorAxis / (semiMajorAxis * semiMajorAxis))
 
-            Dim rho As Double = firstCurvature * (1 - eccentricity * eccentricity) / Math.Pow((1 - eccentricity * eccentricity * (Math.Sin(meanLatitude) * Math.Sin(meanLatitude))), 1.5)
-            Dim nu As Double = firstCurvature / Math.Sqrt(1 - eccentricity * eccentricity * (Math.Sin(meanLatitude) * Math.Sin(meanLatitude)))
+            Dim rho As Double = semiMajorAxis * (1 - eccentricity * eccentricity) / Math.Pow((1 - eccentricity * eccentricity * (Math.Sin(meanLatitude) * Math.Sin(meanLatitude))), 1.5)
+            Dim nu As Double = semiMajorAxis / Math.Sqrt(1 - eccentricity * eccentricity * (Math.Sin(meanLatitude) * Math.Sin(meanLatitude)))
 
             ' Blends the meridian radius rho and the prime vertical radius nu, weighted by how
             ' much of the move is north-south and how much is east-west. A pure north-south
             ' move uses rho alone, and a pure east-west move uses nu alone. When both changes
             ' are zero the weights are 0/0, which makes the distance NaN; the check below
             ' turns that into zero.
-            Dim radiusOfCurvatureMeridian As Double = rho * (latitudeChange / (latitudeChange + longitudeChange)) + nu * (longitudeChange / (latitudeChange + longitudeChange))
+            Dim radiusOfCurvature As Double = rho * (latitudeChange / (latitudeChange + longitudeChange)) + nu * (longitudeChange / (latitudeChange + longitudeChange))
             Dim sinHalfLatitudeChange As Double = Math.Sin(latitudeChange / 2)
             Dim sinHalfLongitudeChange As Double = Math.Sin(longitudeChange / 2)
-            ' firstCurvature is reused here for the haversine term, so the axis value it held
+            ' semiMajorAxis is reused here for the haversine term, so the axis value it held
             ' is gone after this line. Anything that needs the axis must read it before this
             ' point.
-            firstCurvature = Math.Pow(sinHalfLatitudeChange, 2) + Math.Cos(firstLatitude) * Math.Cos(secondLatitude) * Math.Pow(sinHalfLongitudeChange, 2)
+            semiMajorAxis = Math.Pow(sinHalfLatitudeChange, 2) + Math.Cos(firstLatitude) * Math.Cos(secondLatitude) * Math.Pow(sinHalfLongitudeChange, 2)
             ' Rounding can push the haversine term slightly above 1, and Asin returns NaN
             ' there, so Min clamps it. Example: two points 90° apart on the equator give a
             ' term of 0.5 and a central angle of π/2.
-            centralAngle = 2 * Math.Asin(Math.Min(1, Math.Sqrt(firstCurvature)))
-            radialDistance = radiusOfCurvatureMeridian * centralAngle
+            centralAngle = 2 * Math.Asin(Math.Min(1, Math.Sqrt(semiMajorAxis)))
+            radialDistance = radiusOfCurvature * centralAngle
             ' Covers identical points, where the weighted radius above is 0/0.
             If Double.IsNaN(radialDistance) Then radialDistance = 0
             Return New Distance(radialDistance, DistanceUnit.Kilometers)
@@ -643,27 +643,27 @@ Public Class Position : Implements IFormattable
             ' A distance equal to the radius is one radian, about 57.3°.
             rad = distance.ToMeters.Value / Distance.EarthsAverageRadius.Value
             Dim deltaLongitude As Double
-            Dim intLatitude As Double, intLongitude As Double
-            Dim bearingRadians As Double, finalLatitude As Double, finalLongitude As Double, finalDec0 As Double, finalDec1 As Double
+            Dim startLatitude As Double, startLongitude As Double
+            Dim bearingRadians As Double, finalLatitude As Double, finalLongitude As Double, finalLatitudeDegrees As Double, finalLongitudeDegrees As Double
             bearingRadians = bearing.ToRadians.Value
-            intLatitude = Me.Latitude.ToRadians.Value
-            intLongitude = Me.Longitude.ToRadians.Value
+            startLatitude = Me.Latitude.ToRadians.Value
+            startLongitude = Me.Longitude.ToRadians.Value
             ' Spherical destination formula. Example: heading 0 from the equator gives a final
             ' latitude equal to rad and a longitude change of zero.
-            finalLatitude = Math.Asin((Math.Sin(intLatitude) * Math.Cos(rad)) + (Math.Cos(intLatitude) * Math.Sin(rad) * Math.Cos(bearingRadians)))
-            deltaLongitude = Math.Atan2((Math.Sin(bearingRadians) * Math.Sin(rad) * Math.Cos(intLatitude)), (Math.Cos(rad) - (Math.Sin(intLatitude) * Math.Sin(finalLatitude))))
+            finalLatitude = Math.Asin((Math.Sin(startLatitude) * Math.Cos(rad)) + (Math.Cos(startLatitude) * Math.Sin(rad) * Math.Cos(bearingRadians)))
+            deltaLongitude = Math.Atan2((Math.Sin(bearingRadians) * Math.Sin(rad) * Math.Cos(startLatitude)), (Math.Cos(rad) - (Math.Sin(startLatitude) * Math.Sin(finalLatitude))))
             ' Shifts by π, removes whole turns with Mod, then shifts back so that longitudes
             ' past 180° wrap around. Example: a sum of 190° becomes 370 Mod 360 = 10, giving
             ' -170°.
-            finalLongitude = ((intLongitude + deltaLongitude + Math.PI) Mod (2 * Math.PI)) - Math.PI
+            finalLongitude = ((startLongitude + deltaLongitude + Math.PI) Mod (2 * Math.PI)) - Math.PI
             Dim finalLat As New Radian(finalLatitude)
-            finalDec0 = finalLat.ToAngle.DecimalDegrees
+            finalLatitudeDegrees = finalLat.ToAngle.DecimalDegrees
             Dim finalLong As New Radian(finalLongitude)
-            finalDec1 = finalLong.ToAngle.DecimalDegrees
+            finalLongitudeDegrees = finalLong.ToAngle.DecimalDegrees
 
             ' Created without an ellipsoid, so the result is on WGS 1984 whatever this
             ' instance uses.
-            Return New Position(finalDec0, finalDec1)
+            Return New Position(finalLatitudeDegrees, finalLongitudeDegrees)
 
         Catch ex As Exception
             Throw New GpsException("Error while calculating position based on bearing and distance.", ex)
@@ -735,7 +735,7 @@ Public Class Position : Implements IFormattable
             Dim sourceSemiMajorAxis As Double, sourceFlattening As Double, sourceSquaredEccentricity As Double
             Dim deltaSemiMajorAxis As Double, deltaFlattening As Double
             Dim deltaX As Double, deltaY As Double, deltaZ As Double
-            Dim radianResultLatitude As Double, radianResultLongitude As Double
+            Dim resultLatitudeDegrees As Double, resultLongitudeDegrees As Double
 
             sourceSemiMajorAxis = sourceTransform.Datum.Ellipsoid.SemiMajorAxis.Value
             sourceFlattening = sourceTransform.Datum.Ellipsoid.Flattening
@@ -750,7 +750,7 @@ Public Class Position : Implements IFormattable
             deltaZ = -(targetTransform.DZ - sourceTransform.DZ)
 
             Dim flatteningRatio As Double
-            Dim geometryTermLatitude As Double, geometryTermLongitude As Double
+            Dim primeVerticalRadius As Double, meridianRadius As Double
             Dim sinSquaredLatitude As Double
 
             'coordinate differential calculations
@@ -763,26 +763,26 @@ Public Class Position : Implements IFormattable
             flatteningRatio = 1 / (1 - sourceFlattening)
             ' a/sqrt(1 − e² sin² lat), the prime vertical radius of curvature. It is the
             ' divisor of the longitude shift.
-            geometryTermLatitude = sourceSemiMajorAxis / Math.Sqrt(1 - sourceSquaredEccentricity * sinSquaredLatitude)
+            primeVerticalRadius = sourceSemiMajorAxis / Math.Sqrt(1 - sourceSquaredEccentricity * sinSquaredLatitude)
             ' a(1 − e²)/(1 − e² sin² lat)^1.5, the meridian radius of curvature. It is the
             ' divisor of the latitude shift.
-            geometryTermLongitude = sourceSemiMajorAxis * (1 - sourceSquaredEccentricity) / Math.Pow(1 - sourceSquaredEccentricity * sinSquaredLatitude, 1.5)
+            meridianRadius = sourceSemiMajorAxis * (1 - sourceSquaredEccentricity) / Math.Pow(1 - sourceSquaredEccentricity * sinSquaredLatitude, 1.5)
 
-            sourceDeltaLatitude = (-deltaX * sinLatitude * cosLongitude - deltaY * sinLatitude * sinLongitude + deltaZ * cosLatitude + deltaSemiMajorAxis * (geometryTermLatitude * sourceSquaredEccentricity * sinLatitude * cosLatitude / sourceSemiMajorAxis) + deltaFlattening * (geometryTermLongitude * flatteningRatio + geometryTermLatitude / flatteningRatio) * sinLatitude * cosLatitude) / (geometryTermLongitude + height)
+            sourceDeltaLatitude = (-deltaX * sinLatitude * cosLongitude - deltaY * sinLatitude * sinLongitude + deltaZ * cosLatitude + deltaSemiMajorAxis * (primeVerticalRadius * sourceSquaredEccentricity * sinLatitude * cosLatitude / sourceSemiMajorAxis) + deltaFlattening * (meridianRadius * flatteningRatio + primeVerticalRadius / flatteningRatio) * sinLatitude * cosLatitude) / (meridianRadius + height)
             ' cosLatitude nears zero toward the poles, so the longitude shift grows without
             ' bound there.
-            sourceDeltaLongitude = (-deltaX * sinLongitude + deltaY * cosLongitude) / ((geometryTermLatitude + height) * cosLatitude)
+            sourceDeltaLongitude = (-deltaX * sinLongitude + deltaY * cosLongitude) / ((primeVerticalRadius + height) * cosLatitude)
 
             ' Both shifts are in radians and are added to the source coordinates before
             ' conversion back to degrees.
             resultLatitude = sourceDeltaLatitude + Me.Latitude.ToRadians.Value
             resultLongitude = sourceDeltaLongitude + Me.Longitude.ToRadians.Value
 
-            radianResultLatitude = Radian.ToAngle(resultLatitude).DecimalDegrees
-            radianResultLongitude = Radian.ToAngle(resultLongitude).DecimalDegrees
+            resultLatitudeDegrees = Radian.ToAngle(resultLatitude).DecimalDegrees
+            resultLongitudeDegrees = Radian.ToAngle(resultLongitude).DecimalDegrees
             ' The result carries no ellipsoid and so defaults to WGS 1984, not the target
             ' datum's ellipsoid.
-            Return New Position(radianResultLatitude, radianResultLongitude)
+            Return New Position(resultLatitudeDegrees, resultLongitudeDegrees)
         Catch ex As Exception
             Throw New GpsException("Error while converting position to another local datum.", ex)
         End Try
@@ -969,12 +969,12 @@ Public Class Position : Implements IFormattable
     ''' <remarks></remarks>
     Public Function ToUtmPosition(ByVal ellipsoid As Ellipsoid) As UtmPosition
         'code from http://shoreline.noaa.gov/digitalcoast/data/trimtutorial/UTM/degrees_to_utm.html
-        Dim ramr As Double = ellipsoid.EquatorialRadius.Value 'semimajor radius of the ellipsoid
+        Dim equatorialRadius As Double = ellipsoid.EquatorialRadius.Value 'semimajor radius of the ellipsoid
         Dim eccSquared As Double = (ellipsoid.Eccentricity) ^ 2 'eccentricity squared of the ellipsoid
         Dim k0 As Double = 0.9996 'UTM scale factor = 0.9996, constant
         Dim longOrig As New Longitude() 'reference longitude of the zone
 
-        Dim xOfUTMzone As Integer 'xOfUTMzone east-west
+        Dim zoneNumber As Integer 'UTM zone number, east-west
 
         Dim utmeasting As Double 'UTM easting
         Dim utmnorthing As Double 'UTM northing
@@ -994,33 +994,33 @@ Public Class Position : Implements IFormattable
         Dim longTemp As Double = (Me.Longitude.DecimalDegrees + 180) - Angle.Int((Me.Longitude.DecimalDegrees + 180) / 360) * 360 - 180
 
         'find the UTM zone
-        xOfUTMzone = Angle.Int((longTemp + 180) / 6) + 1
+        zoneNumber = Angle.Int((longTemp + 180) / 6) + 1
         ' Latitudes from 56 up to 64 with longitudes from 3 up to 12 are forced into zone 32,
         ' overriding the plain 6° split. Example of the plain split: longitude 10.5 gives
         ' Int(190.5 / 6) + 1 = 32.
-        If ((Me.Latitude.DecimalDegrees >= 56) And (Me.Latitude.DecimalDegrees < 64)) And ((longTemp >= 3) And (longTemp < 12)) Then xOfUTMzone = 32
+        If ((Me.Latitude.DecimalDegrees >= 56) And (Me.Latitude.DecimalDegrees < 64)) And ((longTemp >= 3) And (longTemp < 12)) Then zoneNumber = 32
         'special zones for Svalbard
         If (Me.Latitude.DecimalDegrees >= 72) And (Me.Latitude.DecimalDegrees < 84) Then
             ' From latitude 72 up to 84 only the odd zones 31 to 37 are used, each spanning
             ' more than 6°. Longitudes outside 0 to 42 keep the plain zone.
             If (longTemp >= 0) And (longTemp < 9) Then
-                xOfUTMzone = 31
+                zoneNumber = 31
             ElseIf (longTemp >= 9) And (longTemp < 21) Then
-                xOfUTMzone = 33
+                zoneNumber = 33
             ElseIf (longTemp >= 21) And (longTemp < 33) Then
-                xOfUTMzone = 35
+                zoneNumber = 35
             ElseIf (longTemp >= 33) And (longTemp < 42) Then
-                xOfUTMzone = 37
+                zoneNumber = 37
             End If
         End If
         ' Example: zone 32 has its central meridian at 31 × 6 − 180 + 3 = 9°.
-        longOrig.DecimalDegrees = ((xOfUTMzone - 1) * 6) - 180 + 3 'UTM zone central meridian
+        longOrig.DecimalDegrees = ((zoneNumber - 1) * 6) - 180 + 3 'UTM zone central meridian
         longOrigRad = longOrig.ToRadians.Value
 
         'compute the UTM easting and northing from the latitude and the eccentricity
         epsilonSquared = eccSquared / (1 - eccSquared)
         ' Prime vertical radius of curvature at this latitude.
-        n = ramr / Math.Sqrt(1 - ((eccSquared) * Math.Sin(latRad) * (Math.Sin(latRad))))
+        n = equatorialRadius / Math.Sqrt(1 - ((eccSquared) * Math.Sin(latRad) * (Math.Sin(latRad))))
         tanLatSquared = Math.Tan(latRad) * Math.Tan(latRad)
         e2cosLatSquared = epsilonSquared * Math.Cos(latRad) * Math.Cos(latRad)
         ' Term A is the longitude offset from the zone's central meridian, in radians, scaled
@@ -1028,7 +1028,7 @@ Public Class Position : Implements IFormattable
         a = Math.Cos(latRad) * (longRad - longOrigRad)
 
         ' Meridian arc length from the equator to this latitude, as a series in e².
-        mm = ramr * (((1 - (eccSquared / 4) - ((3 * eccSquared * eccSquared) / 64) - ((5 * eccSquared * eccSquared * eccSquared) / 256)) * latRad) - (((3 * eccSquared) / 8) + ((3 * eccSquared * eccSquared) / 32) + ((45 * eccSquared * eccSquared * eccSquared) / 1024)) * Math.Sin(2 * latRad) + (((15 * eccSquared * eccSquared) / 256) + ((45 * eccSquared * eccSquared * eccSquared) / 1024)) * Math.Sin(4 * latRad) - (((35 * eccSquared * eccSquared * eccSquared) / 3072) * Math.Sin(6 * latRad)))
+        mm = equatorialRadius * (((1 - (eccSquared / 4) - ((3 * eccSquared * eccSquared) / 64) - ((5 * eccSquared * eccSquared * eccSquared) / 256)) * latRad) - (((3 * eccSquared) / 8) + ((3 * eccSquared * eccSquared) / 32) + ((45 * eccSquared * eccSquared * eccSquared) / 1024)) * Math.Sin(2 * latRad) + (((15 * eccSquared * eccSquared) / 256) + ((45 * eccSquared * eccSquared * eccSquared) / 1024)) * Math.Sin(4 * latRad) - (((35 * eccSquared * eccSquared * eccSquared) / 3072) * Math.Sin(6 * latRad)))
         ' The 500,000 m false easting places the central meridian at 500 km, so eastings
         ' within a zone stay positive.
         utmeasting = (k0 * n * (a + (((1 - tanLatSquared + e2cosLatSquared) * a * a * a) / 6) + ((5 - (18 * tanLatSquared) + (tanLatSquared * tanLatSquared) + (72 * e2cosLatSquared) - (58 * epsilonSquared)) * a * a * a * a * a) / 120)) + 500000.0
@@ -1039,7 +1039,7 @@ Public Class Position : Implements IFormattable
 
         ' The zone text is the zone number followed by the name of the UtmZoneLetter enum
         ' member.
-        Dim utm As New UtmPosition(CStr(xOfUTMzone) & CType(Me.Latitude.UtmZoneLetter, System.Enum).ToString, New Distance(utmeasting, DistanceUnit.Meters), New Distance(utmnorthing, DistanceUnit.Meters))
+        Dim utm As New UtmPosition(CStr(zoneNumber) & CType(Me.Latitude.UtmZoneLetter, System.Enum).ToString, New Distance(utmeasting, DistanceUnit.Meters), New Distance(utmnorthing, DistanceUnit.Meters))
         Return utm
     End Function
 
