@@ -579,7 +579,7 @@ Public Class UtmPosition
 
     Dim cmerid As Double
     Dim zoneDesignator As String
-    Dim phi1Rad, n1, note, radianLat, t1, c1 As Double
+    Dim phi1Rad, n1, meridianArc, meridianRadius, t1, c1 As Double
     Dim distanceFromEquator As Radian
     Dim d As Double
     Dim longitude As Radian
@@ -616,10 +616,10 @@ Public Class UtmPosition
     ' -177.
     cmerid = ((cm - 1) * 6) - 180 + 3
     eccenSquaredPrime = eccenSquared / (1 - eccenSquared)
-    note = y / scaleFactor
+    meridianArc = y / scaleFactor
     ' Turns the meridian arc length into the rectifying angle (radians), using the first terms
     ' of the eccentricity series.
-    d = note / (semiMajor * (1 - eccenSquared / 4 - 3 * eccenSquared * eccenSquared / 64 - 5 * eccenSquared * eccenSquared * eccenSquared / 256))
+    d = meridianArc / (semiMajor * (1 - eccenSquared / 4 - 3 * eccenSquared * eccenSquared / 64 - 5 * eccenSquared * eccenSquared * eccenSquared / 256))
     ' Footprint latitude in radians: the latitude on the central meridian whose arc length
     ' equals the northing.
     phi1Rad = d + ((3 * e1 / 2) - (27 * e1 * e1 * e1 / 32)) * Math.Sin(2 * d) + ((21 * e1 * e1 / 16) - (55 * e1 * e1 * e1 * e1 / 32)) * Math.Sin(4 * d) + 151 * e1 * e1 * e1 / 96 * Math.Sin(6 * d)
@@ -629,12 +629,12 @@ Public Class UtmPosition
     n1 = semiMajor / Math.Sqrt(1 - eccenSquared * Math.Sin(phi1Rad) * Math.Sin(phi1Rad))
     t1 = Math.Tan(phi1Rad) * Math.Tan(phi1Rad)
     c1 = eccenSquaredPrime * Math.Cos(phi1Rad) * Math.Cos(phi1Rad)
-    ' Meridian radius of curvature a(1-e²)/(1-e² sin²φ)^1.5, despite the variable's name.
-    radianLat = semiMajor * (1 - eccenSquared) / Math.Pow(1 - eccenSquared * Math.Sin(phi1Rad) * Math.Sin(phi1Rad), 1.5)
+    ' Meridian radius of curvature a(1-e²)/(1-e² sin²φ)^1.5.
+    meridianRadius = semiMajor * (1 - eccenSquared) / Math.Pow(1 - eccenSquared * Math.Sin(phi1Rad) * Math.Sin(phi1Rad), 1.5)
     ' d is reused here. It now holds the easting offset scaled by n1 and the scale factor, not
     ' the rectifying angle.
     d = x / (n1 * scaleFactor)
-    distanceFromEquator = New Radian(phi1Rad - (n1 * Math.Tan(phi1Rad) / radianLat) * (d * d / 2 - (5 + 3 * t1 + 10 * c1 - 4 * c1 * c1 - 9 * eccenSquaredPrime) * d * d * d * d / 24 + (61 + 90 * t1 + 298 * c1 + 45 * t1 * t1 - 252 * eccenSquaredPrime - 3 * c1 * c1) * d * d * d * d * d * d / 720))
+    distanceFromEquator = New Radian(phi1Rad - (n1 * Math.Tan(phi1Rad) / meridianRadius) * (d * d / 2 - (5 + 3 * t1 + 10 * c1 - 4 * c1 * c1 - 9 * eccenSquaredPrime) * d * d * d * d / 24 + (61 + 90 * t1 + 298 * c1 + 45 * t1 * t1 - 252 * eccenSquaredPrime - 3 * c1 * c1) * d * d * d * d * d * d / 720))
     latValue = distanceFromEquator.ToAngle.DecimalDegrees
     ' Longitude offset from the central meridian, in radians. Dividing by Cos(phi1Rad) makes
     ' this grow without bound as the footprint latitude nears a pole.
