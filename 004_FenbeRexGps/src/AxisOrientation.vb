@@ -232,8 +232,8 @@ End Enum
     Public Overrides Function GetHashCode() As Integer
         ' XOR does not depend on order, so swapping X and Y gives the same hash. When two
         ' components hash alike, they cancel out. Equal instances still always hash alike.
-        Dim tmp As Integer = (pX.GetHashCode Xor pY.GetHashCode Xor pZ.GetHashCode)
-        Return (tmp Xor pStandard.GetHashCode Xor pType.GetHashCode)
+        Dim componentHash As Integer = (pX.GetHashCode Xor pY.GetHashCode Xor pZ.GetHashCode)
+        Return (componentHash Xor pStandard.GetHashCode Xor pType.GetHashCode)
     End Function
 
 

@@ -111,7 +111,7 @@ Public Class PositionCollection
     Public ReadOnly Property TotalDistance() As Distance
         Get
             Dim positions As System.Collections.ArrayList
-            Dim b As Position
+            Dim pos As Position
             Dim prevPos As Position = Nothing
             ' Legs are summed over a snapshot of the list. For points A, B and C the total is
             ' AB + BC, and zero or one position gives 0 m.
@@ -122,13 +122,13 @@ Public Class PositionCollection
             Try
                 total = 0
 
-                For Each b In positions
+                For Each pos In positions
                     'first loop, or first iteration
                     If (prevPos Is Nothing) Then
-                        prevPos = b
+                        prevPos = pos
                     Else
-                        total += prevPos.DistanceTo(b).ToMeters().Value
-                        prevPos = b
+                        total += prevPos.DistanceTo(pos).ToMeters().Value
+                        prevPos = pos
                     End If
                 Next
 
