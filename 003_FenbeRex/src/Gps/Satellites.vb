@@ -228,16 +228,16 @@ Public NotInheritable Class Satellites
     <System.Runtime.InteropServices.DispId(5)> _
     Public ReadOnly Property Items() As System.Collections.IList Implements _Satellites.Items
         Get
-            Dim Sats As Satellite
+            Dim Sat As Satellite
             ' A new Collection is built on each call. Changing the returned list does not change
             ' this collection.
             Dim c As New Collection
             With c
-                For Each Sats In List()
+                For Each Sat In List()
                     ' Channels with a PRC of 0 or less are left out, so the result holds between 0
                     ' and 12 satellites.
-                    If Sats.PRC > 0 Then
-                        .Add(Sats)
+                    If Sat.PRC > 0 Then
+                        .Add(Sat)
                     End If
                 Next
             End With
@@ -253,13 +253,13 @@ Public NotInheritable Class Satellites
         ' s starts as Nothing. If no satellite is listed, the function returns Nothing rather than
         ' a string.
         Dim s As String
-        Dim GPGSV As Satellite
-        For Each GPGSV In Items()
-            With GPGSV
+        Dim Sat As Satellite
+        For Each Sat In Items()
+            With Sat
                 If Not .PRC = Nothing Then
                     ' Each listed satellite becomes one line: a tab, the satellite's own text,
                     ' then CR LF. For example, two listed satellites give two such lines.
-                    s = s & Chr(9) & CType(GPGSV, Satellite).ToString() & Chr(13) & Chr(10)
+                    s = s & Chr(9) & CType(Sat, Satellite).ToString() & Chr(13) & Chr(10)
                 End If
             End With
         Next
