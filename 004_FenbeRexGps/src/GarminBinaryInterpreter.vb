@@ -1584,7 +1584,7 @@ Friend Class GarminBinaryInterpreter
         Select Case recordType
             Case GarminRecordType.Records, GarminRecordType.Waypoint, GarminRecordType.ProductData, GarminRecordType.TransferDeviceProtocols
                 data(0) = DLE
-                data(1) = &H15
+                data(1) = NACK
                 data(2) = &H2
                 data(3) = id
                 data(4) = 0
@@ -1596,7 +1596,7 @@ Friend Class GarminBinaryInterpreter
                 data(7) = ETX
             Case Else
                 data(0) = DLE
-                data(1) = &H15
+                data(1) = NACK
                 data(2) = &H2
                 data(3) = id
                 data(4) = 0
