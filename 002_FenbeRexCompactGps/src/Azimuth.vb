@@ -377,7 +377,7 @@ Public NotInheritable Class Azimuth
             End If
 
             Dim iStartIndex, iLastIndex As Integer
-            Dim str, replaceText As String
+            Dim numberFormat, replaceText As String
             Dim hasDecimal As Boolean
 
             ' Handle degrees
@@ -387,16 +387,16 @@ Public NotInheritable Class Azimuth
                 ' The run spans from the first H to the last H. Any other characters between
                 ' them become part of the numeric pattern.
                 replaceText = format.Substring(iStartIndex, iLastIndex - iStartIndex + 1)
-                str = replaceText.Replace("H", "0")
+                numberFormat = replaceText.Replace("H", "0")
 
-                If str.IndexOf(".") > -1 Then
+                If numberFormat.IndexOf(".") > -1 Then
                     hasDecimal = True
                     ' Hours and DecimalDegrees are written through Math.Abs, so the output
                     ' never shows a sign.
-                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(str))
+                    format = format.Replace(replaceText, System.Math.Abs(DecimalDegrees).ToString(numberFormat))
                 Else
                     format = format.Replace(replaceText, _
-                        System.Math.Abs(Hours).ToString(str))
+                        System.Math.Abs(Hours).ToString(numberFormat))
                 End If
             End If
 
@@ -405,19 +405,19 @@ Public NotInheritable Class Azimuth
             If iStartIndex > -1 Then
                 iLastIndex = format.LastIndexOf("M")
                 replaceText = format.Substring(iStartIndex, iLastIndex - iStartIndex + 1)
-                str = replaceText.Replace("M", "0")
+                numberFormat = replaceText.Replace("M", "0")
 
                 ' Once an earlier run has used the decimal point, a later run may not use it
                 ' too.
-                If str.IndexOf(".") > -1 Then
+                If numberFormat.IndexOf(".") > -1 Then
                     If hasDecimal Then
                         Throw New ArgumentException("Only the right-most value of a sexigesimal may be formatted as a decimal.")
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(str))
+                    format = format.Replace(replaceText, Me.DecimalMinutes.ToString(numberFormat))
                 Else
-                    format = format.Replace(replaceText, Me.Minutes.ToString(str))
+                    format = format.Replace(replaceText, Me.Minutes.ToString(numberFormat))
                 End If
             End If
 
@@ -426,17 +426,17 @@ Public NotInheritable Class Azimuth
             If iStartIndex > -1 Then
                 iLastIndex = format.LastIndexOf("S")
                 replaceText = format.Substring(iStartIndex, iLastIndex - iStartIndex + 1)
-                str = replaceText.Replace("S", "0")
+                numberFormat = replaceText.Replace("S", "0")
 
-                If str.IndexOf(".") > -1 Then
+                If numberFormat.IndexOf(".") > -1 Then
                     If hasDecimal Then
                         Throw New ArgumentException("Only the right-most value of a sexigesimal may be formatted as a decimal.")
                     End If
 
                     hasDecimal = True
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
+                    format = format.Replace(replaceText, Me.Seconds.ToString(numberFormat))
                 Else
-                    format = format.Replace(replaceText, Me.Seconds.ToString(str))
+                    format = format.Replace(replaceText, Me.Seconds.ToString(numberFormat))
                 End If
             End If
 
