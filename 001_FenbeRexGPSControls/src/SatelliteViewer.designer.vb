@@ -113,7 +113,7 @@ Friend Class SatelliteViewerDesigner
 
     Protected Overrides Sub OnPaintAdornments(ByVal pe As System.Windows.Forms.PaintEventArgs)
         Dim G As System.Drawing.Graphics = pe.Graphics
-        Dim DegreesPerPixel As Double
+        Dim Rotation As Double
         Dim ControlCenterX As Single = CSng(pSatelliteViewer.Width / 2)
         Dim ControlCenterY As Single = CSng(pSatelliteViewer.Height / 2)
         Dim FixLinePen As New System.Drawing.Pen(pSatelliteViewer.FixLineColor, 5)
@@ -121,35 +121,35 @@ Friend Class SatelliteViewerDesigner
         Dim DegreesToRadiansFactor As Double = Math.PI / 180
         Select Case pSatelliteViewer.RotationMode
             Case RotationMode.RotateBearingArrow
-                DegreesPerPixel = 180
+                Rotation = 180
             Case RotationMode.RotateControlToBearing
-                DegreesPerPixel = 180 + pSatelliteViewer.Bearing
+                Rotation = 180 + pSatelliteViewer.Bearing
         End Select
         G.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         G.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
 
-        Dim SatelliteDegrees As Double = DegreesPerPixel - pSatelliteViewer.Bearing
+        Dim ArrowRotation As Double = Rotation - pSatelliteViewer.Bearing
 
-        Dim ArrowBaseDx As Single = CSng(Math.Sin(SatelliteDegrees * DegreesToRadiansFactor) * (ControlCenterX - 10))
+        Dim ArrowBaseDx As Single = CSng(Math.Sin(ArrowRotation * DegreesToRadiansFactor) * (ControlCenterX - 10))
         Dim ArrowHeadDx As Single
-        Dim ArrowBaseDy As Single = CSng(Math.Cos(SatelliteDegrees * DegreesToRadiansFactor) * (ControlCenterY - 10))
+        Dim ArrowBaseDy As Single = CSng(Math.Cos(ArrowRotation * DegreesToRadiansFactor) * (ControlCenterY - 10))
         Dim ArrowHeadDy As Single
         G.DrawLine(ArrowPen, ControlCenterX, ControlCenterY, ControlCenterX + ArrowBaseDx, ControlCenterY + ArrowBaseDy)
-        ArrowHeadDx = CSng(Math.Sin((SatelliteDegrees - 3) * DegreesToRadiansFactor) * (ControlCenterX - 20))
-        ArrowHeadDy = CSng(Math.Cos((SatelliteDegrees - 3) * DegreesToRadiansFactor) * (ControlCenterY - 20))
+        ArrowHeadDx = CSng(Math.Sin((ArrowRotation - 3) * DegreesToRadiansFactor) * (ControlCenterX - 20))
+        ArrowHeadDy = CSng(Math.Cos((ArrowRotation - 3) * DegreesToRadiansFactor) * (ControlCenterY - 20))
         G.DrawLine(ArrowPen, ControlCenterX + ArrowBaseDx, ControlCenterY + ArrowBaseDy, ControlCenterX + ArrowHeadDx, ControlCenterY + ArrowHeadDy)
-        ArrowHeadDx = CSng(Math.Sin((SatelliteDegrees + 3) * DegreesToRadiansFactor) * (ControlCenterX - 20))
-        ArrowHeadDy = CSng(Math.Cos((SatelliteDegrees + 3) * DegreesToRadiansFactor) * (ControlCenterY - 20))
+        ArrowHeadDx = CSng(Math.Sin((ArrowRotation + 3) * DegreesToRadiansFactor) * (ControlCenterX - 20))
+        ArrowHeadDy = CSng(Math.Cos((ArrowRotation + 3) * DegreesToRadiansFactor) * (ControlCenterY - 20))
         G.DrawLine(ArrowPen, ControlCenterX + ArrowBaseDx, ControlCenterY + ArrowBaseDy, ControlCenterX + ArrowHeadDx, ControlCenterY + ArrowHeadDy)
 
         Dim Satellite As DesignerSatellite
 
         For Each Satellite In pDemoSatellites
             Dim SatelliteIndex As Integer = Satellite.Index
-            Dim SatellitePolarDegrees As Double = (DegreesPerPixel - Satellite.Azimuth) * DegreesToRadiansFactor
+            Dim SatellitePolarRadians As Double = (Rotation - Satellite.Azimuth) * DegreesToRadiansFactor
             Dim SatellitePolarRadius As Double = 90 - Satellite.Elevation
-            Dim SatelliteOffsetX As Single = CSng(Math.Sin(SatellitePolarDegrees) * SatellitePolarRadius * (ControlCenterX / 90))
-            Dim SatelliteOffsetY As Single = CSng(Math.Cos(SatellitePolarDegrees) * SatellitePolarRadius * (ControlCenterY / 90))
+            Dim SatelliteOffsetX As Single = CSng(Math.Sin(SatellitePolarRadians) * SatellitePolarRadius * (ControlCenterX / 90))
+            Dim SatelliteOffsetY As Single = CSng(Math.Cos(SatellitePolarRadians) * SatellitePolarRadius * (ControlCenterY / 90))
             If Satellite.Azimuth > 0 And Satellite.Elevation > 0 Then
                 If Satellite.IsFixObtained Then
                     G.DrawLine(FixLinePen, ControlCenterX + SatelliteOffsetX, ControlCenterY + SatelliteOffsetY, ControlCenterX, ControlCenterY)
@@ -158,10 +158,10 @@ Friend Class SatelliteViewerDesigner
         Next
         For Each Satellite In pDemoSatellites
             Dim SatelliteIndex As Integer = Satellite.Index
-            Dim SatellitePolarDegrees As Double = (DegreesPerPixel - Satellite.Azimuth) * DegreesToRadiansFactor
+            Dim SatellitePolarRadians As Double = (Rotation - Satellite.Azimuth) * DegreesToRadiansFactor
             Dim SatellitePolarRadius As Double = 90 - Satellite.Elevation
-            Dim SatelliteOffsetX As Single = CSng(Math.Sin(SatellitePolarDegrees) * SatellitePolarRadius * (ControlCenterX / 90))
-            Dim SatelliteOffsetY As Single = CSng(Math.Cos(SatellitePolarDegrees) * SatellitePolarRadius * (ControlCenterY / 90))
+            Dim SatelliteOffsetX As Single = CSng(Math.Sin(SatellitePolarRadians) * SatellitePolarRadius * (ControlCenterX / 90))
+            Dim SatelliteOffsetY As Single = CSng(Math.Cos(SatellitePolarRadians) * SatellitePolarRadius * (ControlCenterY / 90))
             Dim SatelliteX As Single = ControlCenterX + SatelliteOffsetX
             Dim SatelliteY As Single = ControlCenterY + SatelliteOffsetY
             If Satellite.Azimuth > 0 And Satellite.Elevation > 0 Then
