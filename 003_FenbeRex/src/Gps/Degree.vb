@@ -505,7 +505,7 @@ Namespace FenbeRex.Gps
         <DispId(9)> _
         Public Function ToRadians() As Double Implements IDegree.ToRadians
             ' Multiplies by π/180 and keeps the sign: -16.5 gives about -0.28798.
-            Return CDbl(dDecimalDegrees * Math.PI / 180)
+            Return dDecimalDegrees * Math.PI / 180
         End Function
 
         ''' <summary>

@@ -259,7 +259,7 @@ Public NotInheritable Class Satellites
                 If Not .PRC = Nothing Then
                     ' Each listed satellite becomes one line: a tab, the satellite's own text,
                     ' then CR LF. For example, two listed satellites give two such lines.
-                    s = s & Chr(9) & CType(Sat, Satellite).ToString() & Chr(13) & Chr(10)
+                    s = s & Chr(9) & Sat.ToString() & Chr(13) & Chr(10)
                 End If
             End With
         Next

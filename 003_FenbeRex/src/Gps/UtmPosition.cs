@@ -812,7 +812,7 @@ namespace FenbeRex.Gps
 		/// </summary>
 		/// <returns>Hash code for the UtmPosition.</returns>
 		/// <remarks>The GetHashCode method combines the hash codes of the zone letter, Easting and Northing by their remainders and returns a single hash code representation.</remarks>
-		public override int GetHashCode() { return (int)this.ZoneLetter.GetHashCode() % this.Easting.ToMeters().GetHashCode() % this.Northing.ToMeters().GetHashCode(); }
+		public override int GetHashCode() { return this.ZoneLetter.GetHashCode() % this.Easting.ToMeters().GetHashCode() % this.Northing.ToMeters().GetHashCode(); }
 
 
 

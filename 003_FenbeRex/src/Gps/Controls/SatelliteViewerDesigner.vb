@@ -85,21 +85,21 @@ Namespace FenbeRex.Gps.Controls
 
                 SetProperty("BackColor", SystemColors.Control)
                 SetProperty("BearingArrowColor", Color.FromArgb(64, 0, 0, 64))
-                SetProperty("BearingLineColor", Color.FromArgb(CInt(200), 128, 0, 0))
-                SetProperty("CompassColor", Color.FromArgb(CInt(200), 0, 0, 0))
+                SetProperty("BearingLineColor", Color.FromArgb(200, 128, 0, 0))
+                SetProperty("CompassColor", Color.FromArgb(200, 0, 0, 0))
                 ' Reuses the control's own Font for both compass and code text.
                 SetProperty("CompassFont", .Font)
                 SetProperty("CompassOutlineColor", Color.FromArgb(128, 0, 0, 0))
-                SetProperty("FixLineColor", Color.FromArgb(CInt(200), 0, 255, 0))
-                SetProperty("GoodSignalFillColor", Color.FromArgb(CInt(200), 0, 255, 0))
-                SetProperty("GoodSignalOutlineColor", Color.FromArgb(CInt(200), 0, 0, 0))
-                SetProperty("ModerateSignalFillColor", Color.FromArgb(CInt(200), 255, 255, 0))
-                SetProperty("ModerateSignalOutlineColor", Color.FromArgb(CInt(200), 0, 0, 0))
-                SetProperty("NoSignalFillColor", Color.FromArgb(CInt(200), 128, 128, 128))
-                SetProperty("NoSignalOutlineColor", Color.FromArgb(CInt(200), 0, 0, 0))
-                SetProperty("PoorSignalFillColor", Color.FromArgb(CInt(200), 255, 0, 0))
-                SetProperty("PoorSignalOutlineColor", Color.FromArgb(CInt(200), 0, 0, 0))
-                SetProperty("PseudoRandomCodeColor", Color.FromArgb(CInt(200), 0, 0, 0))
+                SetProperty("FixLineColor", Color.FromArgb(200, 0, 255, 0))
+                SetProperty("GoodSignalFillColor", Color.FromArgb(200, 0, 255, 0))
+                SetProperty("GoodSignalOutlineColor", Color.FromArgb(200, 0, 0, 0))
+                SetProperty("ModerateSignalFillColor", Color.FromArgb(200, 255, 255, 0))
+                SetProperty("ModerateSignalOutlineColor", Color.FromArgb(200, 0, 0, 0))
+                SetProperty("NoSignalFillColor", Color.FromArgb(200, 128, 128, 128))
+                SetProperty("NoSignalOutlineColor", Color.FromArgb(200, 0, 0, 0))
+                SetProperty("PoorSignalFillColor", Color.FromArgb(200, 255, 0, 0))
+                SetProperty("PoorSignalOutlineColor", Color.FromArgb(200, 0, 0, 0))
+                SetProperty("PseudoRandomCodeColor", Color.FromArgb(200, 0, 0, 0))
                 SetProperty("PseudoRandomCodeFont", .Font)
 
                 .ResumeLayout()
@@ -113,22 +113,22 @@ Namespace FenbeRex.Gps.Controls
                 .SuspendLayout()
 
                 SetProperty("BackColor", Color.Black)
-                SetProperty("BearingArrowColor", Color.FromArgb(CInt(160), 255, 128, 0))
-                SetProperty("BearingLineColor", Color.FromArgb(CInt(200), 255, 0, 0))
-                SetProperty("CompassColor", Color.FromArgb(CInt(230), 192, 255, 192))
+                SetProperty("BearingArrowColor", Color.FromArgb(160, 255, 128, 0))
+                SetProperty("BearingLineColor", Color.FromArgb(200, 255, 0, 0))
+                SetProperty("CompassColor", Color.FromArgb(230, 192, 255, 192))
                 ' Creates new Font objects each time this preset is applied.
                 SetProperty("CompassFont", New Font("Tahoma", 9.75!))
-                SetProperty("CompassOutlineColor", Color.FromArgb(CInt(200), 0, 255, 0))
-                SetProperty("FixLineColor", Color.FromArgb(CInt(128), 128, 128, 255))
-                SetProperty("GoodSignalFillColor", Color.FromArgb(CInt(128), 0, 255, 0))
+                SetProperty("CompassOutlineColor", Color.FromArgb(200, 0, 255, 0))
+                SetProperty("FixLineColor", Color.FromArgb(128, 128, 128, 255))
+                SetProperty("GoodSignalFillColor", Color.FromArgb(128, 0, 255, 0))
                 SetProperty("GoodSignalOutlineColor", Color.Lime)
-                SetProperty("ModerateSignalFillColor", Color.FromArgb(CInt(128), 255, 255, 0))
+                SetProperty("ModerateSignalFillColor", Color.FromArgb(128, 255, 255, 0))
                 SetProperty("ModerateSignalOutlineColor", Color.Yellow)
-                SetProperty("NoSignalFillColor", Color.FromArgb(CInt(128), 128, 128, 128))
-                SetProperty("NoSignalOutlineColor", Color.FromArgb(CInt(200), 0, 0, 0))
-                SetProperty("PoorSignalFillColor", Color.FromArgb(CInt(128), 255, 0, 0))
+                SetProperty("NoSignalFillColor", Color.FromArgb(128, 128, 128, 128))
+                SetProperty("NoSignalOutlineColor", Color.FromArgb(200, 0, 0, 0))
+                SetProperty("PoorSignalFillColor", Color.FromArgb(128, 255, 0, 0))
                 SetProperty("PoorSignalOutlineColor", Color.Red)
-                SetProperty("PseudoRandomCodeColor", Color.FromArgb(CInt(200), 192, 255, 192))
+                SetProperty("PseudoRandomCodeColor", Color.FromArgb(200, 192, 255, 192))
                 SetProperty("PseudoRandomCodeFont", New Font("Tahoma", 12.0!))
 
                 .ResumeLayout()
@@ -187,18 +187,18 @@ Namespace FenbeRex.Gps.Controls
                 ' LineAngle is 180 minus the bearing in NorthUp mode, and exactly 180 in BearingUp
                 ' mode, so in BearingUp the arrow always points up. For example, NorthUp with
                 ' bearing 90 gives 90°, so DeltaX = CenterX - 10 and the arrow points right.
-                Dim DeltaX As Single = CSng((Math.Sin(CDbl(LineAngle * DegreeToRadians)) * (CenterX - 10)))
-                Dim DeltaY As Single = CSng((Math.Cos(CDbl(LineAngle * DegreeToRadians)) * (CenterY - 10)))
+                Dim DeltaX As Single = CSng((Math.Sin(LineAngle * DegreeToRadians) * (CenterX - 10)))
+                Dim DeltaY As Single = CSng((Math.Cos(LineAngle * DegreeToRadians) * (CenterY - 10)))
 
                 'Draw Arrows
                 g.DrawLine(BearingPen, CenterX, CenterY, CenterX + DeltaX, CenterY + DeltaY)
                 ' The arrowhead barbs sit 3° either side of the shaft and 10 px closer to the
                 ' centre than its tip.
-                Dim ArrowX As Single = CSng((Math.Sin(CDbl(((LineAngle - 3) * DegreeToRadians))) * (CenterX - 20)))
-                Dim ArrowY As Single = CSng((Math.Cos(CDbl(((LineAngle - 3) * DegreeToRadians))) * (CenterY - 20)))
+                Dim ArrowX As Single = CSng((Math.Sin(((LineAngle - 3) * DegreeToRadians)) * (CenterX - 20)))
+                Dim ArrowY As Single = CSng((Math.Cos(((LineAngle - 3) * DegreeToRadians)) * (CenterY - 20)))
                 g.DrawLine(BearingPen, CenterX + DeltaX, CenterY + DeltaY, CenterX + ArrowX, CenterY + ArrowY)
-                ArrowX = CSng((Math.Sin(CDbl(((LineAngle + 3) * DegreeToRadians))) * (CenterX - 20)))
-                ArrowY = CSng((Math.Cos(CDbl(((LineAngle + 3) * DegreeToRadians))) * (CenterY - 20)))
+                ArrowX = CSng((Math.Sin(((LineAngle + 3) * DegreeToRadians)) * (CenterX - 20)))
+                ArrowY = CSng((Math.Cos(((LineAngle + 3) * DegreeToRadians)) * (CenterY - 20)))
                 g.DrawLine(BearingPen, CenterX + DeltaX, CenterY + DeltaY, CenterX + ArrowX, CenterY + ArrowY)
 
                 'Paint Satellites
@@ -212,8 +212,8 @@ Namespace FenbeRex.Gps.Controls
                         ' arrow.
                         SatelliteAzimuthLine = (Bearing - .Azimuth) * DegreeToRadians
                         ElevationAngle = 90 - .Elevation
-                        SatelliteXAngle = CSng((Math.Sin(CDbl(SatelliteAzimuthLine)) * ElevationAngle * (CenterX / 90)))
-                        SatelliteYAngle = CSng((Math.Cos(CDbl(SatelliteAzimuthLine)) * ElevationAngle * (CenterY / 90)))
+                        SatelliteXAngle = CSng((Math.Sin(SatelliteAzimuthLine) * ElevationAngle * (CenterX / 90)))
+                        SatelliteYAngle = CSng((Math.Cos(SatelliteAzimuthLine) * ElevationAngle * (CenterY / 90)))
                         ' Fix lines are drawn in their own pass before any symbol, so the symbols
                         ' painted in the second loop cover the line ends. Satellites with azimuth
                         ' or elevation of 0 or less are skipped in both passes.
@@ -229,8 +229,8 @@ Namespace FenbeRex.Gps.Controls
                             Index = .Index
                             SatelliteAzimuthLine = (Bearing - .Azimuth) * DegreeToRadians
                             ElevationAngle = 90 - .Elevation
-                            SatelliteXAngle = CSng((Math.Sin(CDbl(SatelliteAzimuthLine)) * ElevationAngle * (CenterX / 90)))
-                            SatelliteYAngle = CSng((Math.Cos(CDbl(SatelliteAzimuthLine)) * ElevationAngle * (CenterY / 90)))
+                            SatelliteXAngle = CSng((Math.Sin(SatelliteAzimuthLine) * ElevationAngle * (CenterX / 90)))
+                            SatelliteYAngle = CSng((Math.Cos(SatelliteAzimuthLine) * ElevationAngle * (CenterY / 90)))
                             SatelliteCenterX = CenterX + SatelliteXAngle
                             SatelliteCenterY = CenterY + SatelliteYAngle
 
