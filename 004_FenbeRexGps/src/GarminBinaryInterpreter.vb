@@ -534,10 +534,10 @@ Friend Class GarminBinaryInterpreter
     ''' byte follows, the count is negative and Encoding.ASCII throws.
     ''' </summary>
     Private Function GetString(ByVal data() As Byte, ByRef index As Integer) As String
-        Dim x As Integer
-        x = IndexOf(data, index, 0)
-        Dim output As String = Encoding.ASCII.GetString(data, index, x - index)
-        index += x - index + 1
+        Dim terminator As Integer
+        terminator = IndexOf(data, index, 0)
+        Dim output As String = Encoding.ASCII.GetString(data, index, terminator - index)
+        index += terminator - index + 1
         Return output
     End Function
 
@@ -1501,7 +1501,7 @@ Friend Class GarminBinaryInterpreter
     ''' </summary>
     Private Function ParseTransferComplete(ByVal data() As Byte) As Boolean
         Dim id As GarminRecordType
-        Dim ct As GarminCommandType
+        Dim commandType As GarminCommandType
         Try
             CommandAcknowledge(GarminRecordType.TransferComplete)
 
@@ -1546,23 +1546,23 @@ Friend Class GarminBinaryInterpreter
                             ' The command code at data(3) maps back to the command type that
                             ' started the transfer.
                             Select Case data(3)
-                                Case &H1 : ct = GarminCommandType.TransferAlmanac
-                                Case &H5 : ct = GarminCommandType.TransferDateTime
-                                Case &H2 : ct = GarminCommandType.TransferPosition
-                                Case &H3 : ct = GarminCommandType.TransferProximityWaypoints
-                                Case &H4 : ct = GarminCommandType.TransferRoutes
-                                Case &H6 : ct = GarminCommandType.TransferTracks
-                                Case &H7 : ct = GarminCommandType.TransferWaypoints
+                                Case &H1 : commandType = GarminCommandType.TransferAlmanac
+                                Case &H5 : commandType = GarminCommandType.TransferDateTime
+                                Case &H2 : commandType = GarminCommandType.TransferPosition
+                                Case &H3 : commandType = GarminCommandType.TransferProximityWaypoints
+                                Case &H4 : commandType = GarminCommandType.TransferRoutes
+                                Case &H6 : commandType = GarminCommandType.TransferTracks
+                                Case &H7 : commandType = GarminCommandType.TransferWaypoints
                             End Select
                         Case DeviceCommandProtocol.GarminA011
                             Select Case data(3)
-                                Case &H15 : ct = GarminCommandType.TransferWaypoints
+                                Case &H15 : commandType = GarminCommandType.TransferWaypoints
                             End Select
                     End Select
             End Select
 
             'Complete waypoint download
-            Select Case ct
+            Select Case commandType
                 Case GarminCommandType.StartPositionVelocityTimeData
                 Case GarminCommandType.TransferWaypoints
                     IsWaitingForWaypoints = False
