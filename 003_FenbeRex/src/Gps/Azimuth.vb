@@ -252,8 +252,7 @@ Namespace FenbeRex.GPS
             lHours = Math.Floor(dDecimalDegrees)
             Dim min As Double = (dDecimalDegrees - lHours) * 60
             lMinutes = Math.Floor(min)
-            Dim sec As Double = (min - lMinutes) * 60
-            dSeconds = sec
+            dSeconds = (min - lMinutes) * 60
         End Sub
 
         Private Sub SetDecimalDegrees()

@@ -195,8 +195,7 @@ Namespace FenbeRex.Gps
             End Get
             Set(ByVal Value As Double)
                 lMinutes = IntegerPortion(Value)
-                Dim dSeconds As Double = (Value - lMinutes) * 60
-                Me.dSeconds = dSeconds
+                Me.dSeconds = (Value - lMinutes) * 60
                 SetDecimalDegrees()
             End Set
         End Property
@@ -717,12 +716,11 @@ Namespace FenbeRex.Gps
             lHours = IntegerPortion(Math.Abs(dDecimalDegrees))
             Dim dRemainder As Double = (Math.Abs(dDecimalDegrees) - lHours) * 60
             lMinutes = IntegerPortion(dRemainder)
-            Dim dSeconds As Double = (dRemainder - lMinutes) * 60
             ' Fields are written directly, not through the properties, so SetDecimalDegrees is not
             ' triggered and the decimal just set is kept. Hours take their sign from the
             ' indicator, not from dDecimalDegrees, so the two can disagree until Indicator is set
             ' again; the constructors set it last, which brings them back in line.
-            Me.dSeconds = dSeconds
+            Me.dSeconds = (dRemainder - lMinutes) * 60
             ' Set proper hours per indicator.
             If Indicator = DegreeIndicator.West Or Indicator = DegreeIndicator.South Then lHours = -Math.Abs(lHours)
         End Sub
