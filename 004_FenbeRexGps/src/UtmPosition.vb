@@ -431,7 +431,6 @@ Public Class UtmPosition
       Return pZone
     End Get
     Set(ByVal value As String)
-      Dim tmpString As String
       ' A Nothing zone fails on ToUpper before the blank check runs.
       value = value.ToUpper(CultureInfo.InvariantCulture).Trim
       If value = "" Then Throw New ArgumentNullException("Zone", "The Zone of a UTM Position cannot be a blank value.")
@@ -465,8 +464,7 @@ Public Class UtmPosition
       If ZoneNumberAsString = "" And ZoneLetterId = "" Then Throw New ArgumentException("No zone number could be extracted during parsing.  A UtmPosition cannot be created.")
       ' A letter alone, as from a UtmZone, leaves the zone number 0.
       If ZoneNumberAsString <> "" Then ZoneNumberId = CInt(ZoneNumberAsString)
-      tmpString = ZoneLetterId
-      Select Case tmpString
+      Select Case ZoneLetterId
         Case "C" : pZoneLetter = UtmZone.C
         Case "D" : pZoneLetter = UtmZone.D
         Case "E" : pZoneLetter = UtmZone.E

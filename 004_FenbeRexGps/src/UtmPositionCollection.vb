@@ -152,7 +152,6 @@ Public Class UtmPositionCollection
             Dim pos As UtmPosition = Nothing
             Dim lastPos As UtmPosition = Nothing
             Dim list As ArrayList = CType(Me.InnerList.Clone(), ArrayList)
-            Dim dist As Distance
             Dim meters As Double
 
             Try
@@ -169,9 +168,7 @@ Public Class UtmPositionCollection
                     End If
                 Next
 
-                dist = New Distance(meters, DistanceUnit.Meters)
-
-                Return dist
+                Return New Distance(meters, DistanceUnit.Meters)
             Catch ex As Exception
                 ' Any failure in a leg is rethrown as a GpsException with the original as
                 ' inner exception.
