@@ -493,8 +493,8 @@ Namespace FenbeRex.GPS
                 ' A Nothing measurement throws here and ends as InvalidFormatError.
                 Measurement = Measurement.Trim().ToUpper()
                 Dim sMeasurement As String = Measurement
-                Dim oSymbolic As Integer = sMeasurement.IndexOf("°")
-                Dim oDash As Integer = sMeasurement.IndexOf("'")
+                Dim oDegreeSign As Integer = sMeasurement.IndexOf("°")
+                Dim oApostrophe As Integer = sMeasurement.IndexOf("'")
                 Dim oQuote As Integer = sMeasurement.IndexOf("""")
                 ' Indicators are searched in the order N, S, E, W, and the first letter found is
                 ' used. Its position also ends the number in the decimal format.
@@ -502,8 +502,8 @@ Namespace FenbeRex.GPS
                 If oIndicator = -1 Then oIndicator = sMeasurement.IndexOf("S")
                 If oIndicator = -1 Then oIndicator = sMeasurement.IndexOf("E")
                 If oIndicator = -1 Then oIndicator = sMeasurement.IndexOf("W")
-                Dim bSymbolic As Boolean = (oSymbolic > -1)
-                Dim bDash As Boolean = (oDash > -1)
+                Dim bDegreeSign As Boolean = (oDegreeSign > -1)
+                Dim bApostrophe As Boolean = (oApostrophe > -1)
                 Dim bQuote As Boolean = (oQuote > -1)
                 Dim bIndicator As Boolean = (oIndicator > -1)
 
@@ -514,11 +514,11 @@ Namespace FenbeRex.GPS
 
                 Dim strIndicator As String = sMeasurement.Substring(oIndicator, 1)
 
-                If bSymbolic Then
+                If bDegreeSign Then
 
                     ' Format: 112°34'28.08"
                     ' Get hours of measurement.
-                    Dim strHours As String = sMeasurement.Substring(0, oSymbolic)
+                    Dim strHours As String = sMeasurement.Substring(0, oDegreeSign)
                     Try
                         ' The text before ° holds the hours; for 112°34'28.08"N it is 112. Minutes
                         ' lie between ° and ', seconds between ' and ".
@@ -528,8 +528,8 @@ Namespace FenbeRex.GPS
                     End Try
 
                     ' Get the minutes.
-                    If bDash Then
-                        Dim strMinutes As String = sMeasurement.Substring((oSymbolic + 1), (oDash - (oSymbolic + 1))).Trim
+                    If bApostrophe Then
+                        Dim strMinutes As String = sMeasurement.Substring((oDegreeSign + 1), (oApostrophe - (oDegreeSign + 1))).Trim
                         Try
                             oDegree.Minutes = CInt(strMinutes)
                         Catch ex As Exception
@@ -538,7 +538,7 @@ Namespace FenbeRex.GPS
 
                         If bQuote Then
                             ' Get the seconds.
-                            Dim strSeconds As String = sMeasurement.Substring((oDash + 1), (oQuote - (oDash + 1))).Trim
+                            Dim strSeconds As String = sMeasurement.Substring((oApostrophe + 1), (oQuote - (oApostrophe + 1))).Trim
                             Try
                                 oDegree.Seconds = CDbl(strSeconds)
                             Catch ex As Exception
