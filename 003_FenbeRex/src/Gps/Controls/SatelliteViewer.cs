@@ -1017,7 +1017,7 @@ namespace FenbeRex.Gps.Controls
 							}
 							// The code number is centred PadY below the icon. It is formatted with
 							// the invariant culture so digits never depend on the user's locale.
-							DrawCenteredText(g, oSatellite.PseudoRandomCode.ToString(CultureInfo.InvariantCulture), oPseudoRandomCodeFont, (Brush)oPrcBrush, SignalX, SignalY + PadY);
+							DrawCenteredText(g, oSatellite.PseudoRandomCode.ToString(CultureInfo.InvariantCulture), oPseudoRandomCodeFont, oPrcBrush, SignalX, SignalY + PadY);
 						}
 					}
 				}
