@@ -139,7 +139,7 @@ namespace FenbeRex.Gps
 			// A TimeSpan tick is 100 ns, so seconds are multiplied by 10,000,000. For example,
 			// 1500 m at 5 m/s is 300 s, which is 3,000,000,000 ticks. A zero speed gives infinity,
 			// and Convert.ToInt64 throws an OverflowException for it.
-			return new TimeSpan(Convert.ToInt64((distance / rate) * 10000000));
+			return new TimeSpan(Convert.ToInt64((distance / rate) * TimeSpan.TicksPerSecond));
 		}
 		/// <summary>
 		/// Calculates the minimum speed required to travel the total distance of the collection in a specified amount of time.
