@@ -46,12 +46,12 @@ Friend Class GarminTextInterpreter
         If sentence.Length > 12 AndAlso sentence.Substring(1, 12) <> "____________" Then
             Try
                 Year = Convert.ToInt32(sentence.Substring(1, 2), CultureInfo.InvariantCulture)
-                Day = Convert.ToInt32(sentence.Substring(3, 2), CultureInfo.InvariantCulture)
-                Month = Convert.ToInt32(sentence.Substring(5, 2), CultureInfo.InvariantCulture)
+                Month = Convert.ToInt32(sentence.Substring(3, 2), CultureInfo.InvariantCulture)
+                Day = Convert.ToInt32(sentence.Substring(5, 2), CultureInfo.InvariantCulture)
                 Hour = Convert.ToInt32(sentence.Substring(7, 2), CultureInfo.InvariantCulture)
                 Minute = Convert.ToInt32(sentence.Substring(9, 2), CultureInfo.InvariantCulture)
                 Second = Convert.ToInt32(sentence.Substring(11, 2), CultureInfo.InvariantCulture)
-                RaiseEvent UtcDateTimeChanged(Me, New DateTimeEventArgs(New DateTime(2000 + Year, Day, Month, Hour, Minute, Second)))
+                RaiseEvent UtcDateTimeChanged(Me, New DateTimeEventArgs(New DateTime(2000 + Year, Month, Day, Hour, Minute, Second)))
             Catch ex As Exception
                 RaiseEvent ParsingErrorOccurred(Me, New ParsingErrorEventArgs(New ParsingException("Invalid or corrupt Garmin date/time information was received.", ex, sentence)))
             End Try
