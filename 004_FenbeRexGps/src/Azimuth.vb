@@ -318,11 +318,11 @@ Public NotInheritable Class Azimuth
     Public Overloads Function Equals(ByVal value As Azimuth) As Boolean
         ' Compares with a fixed precision of 4. Use the overload below to choose another
         ' precision. A Nothing value throws.
-        Return (MyBase.Equals(CType(value.DecimalDegrees, Double), 4))
+        Return (MyBase.Equals(value.DecimalDegrees, 4))
     End Function
 
     Public Overloads Function Equals(ByVal value As Azimuth, ByVal precision As Int32) As Boolean
-        Return (MyBase.Equals(CType(value.DecimalDegrees, Double), precision))
+        Return (MyBase.Equals(value.DecimalDegrees, precision))
     End Function
 
     Public Overloads Function Equals(ByVal value As CardinalDirection) As Boolean

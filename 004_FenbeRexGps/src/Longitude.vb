@@ -125,7 +125,7 @@ Public Class Longitude : Inherits Angle
         ' The parts are summed as signed numbers: 104, 14 and 3.48 give 104 + 0.23333 +
         ' 0.00097 = 104.2343. Mixed signs change the magnitude, so -104, 14, 0 gives -103.7667
         ' before Hemisphere sets the sign.
-        Me.New(hours + CType(minutes, Double) / 60.0# + seconds / 3600.0#, hemisphere)
+        Me.New(hours + minutes / 60.0# + seconds / 3600.0#, hemisphere)
     End Sub
 
     ''' <summary>

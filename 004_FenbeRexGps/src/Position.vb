@@ -1039,7 +1039,7 @@ Public Class Position : Implements IFormattable
 
         ' The zone text is the zone number followed by the name of the UtmZoneLetter enum
         ' member.
-        Return New UtmPosition(CStr(zoneNumber) & CType(Me.Latitude.UtmZoneLetter, System.Enum).ToString, New Distance(utmeasting, DistanceUnit.Meters), New Distance(utmnorthing, DistanceUnit.Meters))
+        Return New UtmPosition(CStr(zoneNumber) & Me.Latitude.UtmZoneLetter.ToString, New Distance(utmeasting, DistanceUnit.Meters), New Distance(utmnorthing, DistanceUnit.Meters))
     End Function
 
 #End Region
