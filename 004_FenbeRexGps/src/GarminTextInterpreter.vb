@@ -105,9 +105,9 @@ Friend Class GarminTextInterpreter
             End Try
         End If
         Dim EastWest As String
-        Dim EastWest2 As Double
+        Dim EastWestVelocity As Double
         Dim NorthSouth As String
-        Dim NorthSouth2 As Double
+        Dim NorthSouthVelocity As Double
         Dim Speed As Speed
         Dim EastBearing As Azimuth
         Dim WestBearing As Azimuth
@@ -116,27 +116,27 @@ Friend Class GarminTextInterpreter
         If sentence.Length > 49 AndAlso sentence.Substring(40, 10) <> "__________" Then
             Try
                 EastWest = sentence.Substring(40, 1)
-                EastWest2 = Convert.ToDouble(Receiver.ToLocalCulture(sentence.Substring(41, 4)), CultureInfo.InvariantCulture) / 10
+                EastWestVelocity = Convert.ToDouble(Receiver.ToLocalCulture(sentence.Substring(41, 4)), CultureInfo.InvariantCulture) / 10
                 NorthSouth = sentence.Substring(45, 1)
-                NorthSouth2 = Convert.ToDouble(Receiver.ToLocalCulture(sentence.Substring(46, 4)), CultureInfo.InvariantCulture) / 10
+                NorthSouthVelocity = Convert.ToDouble(Receiver.ToLocalCulture(sentence.Substring(46, 4)), CultureInfo.InvariantCulture) / 10
                 ' Speed is the length of the east and north vector. Squaring makes it
                 ' independent of the signs applied below.
-                Speed = New Speed(CType(Math.Sqrt(Math.Pow(EastWest2, 2) + Math.Pow(NorthSouth2, 2)), Double), SpeedUnit.MetersPerSecond)
+                Speed = New Speed(CType(Math.Sqrt(Math.Pow(EastWestVelocity, 2) + Math.Pow(NorthSouthVelocity, 2)), Double), SpeedUnit.MetersPerSecond)
                 RaiseEvent SpeedChanged(Me, New SpeedEventArgs(Speed))
                 ' The signs must be applied before the bearing, which needs the quadrant.
-                If EastWest.ToUpper(CultureInfo.InvariantCulture) = "W" Then EastWest2 = -EastWest2
-                If NorthSouth.ToUpper(CultureInfo.InvariantCulture) = "S" Then NorthSouth2 = -NorthSouth2
+                If EastWest.ToUpper(CultureInfo.InvariantCulture) = "W" Then EastWestVelocity = -EastWestVelocity
+                If NorthSouth.ToUpper(CultureInfo.InvariantCulture) = "S" Then NorthSouthVelocity = -NorthSouthVelocity
                 ' Example: x = 3, y = 3 gives 90 - 45 = 45 degrees. Movement purely north or
                 ' south, or no movement (x = 0), raises no BearingChanged.
-                If EastWest2 > 0 Then
+                If EastWestVelocity > 0 Then
                     'if x is positive:
                     'bearing = 90 - arctan ( y / x ) * 180 / PI
-                    EastBearing = New Azimuth(90 - Math.Atan(NorthSouth2 / EastWest2) * 180 / Math.PI)
+                    EastBearing = New Azimuth(90 - Math.Atan(NorthSouthVelocity / EastWestVelocity) * 180 / Math.PI)
                     RaiseEvent BearingChanged(Me, New AzimuthEventArgs(EastBearing))
-                ElseIf EastWest2 < 0 Then
+                ElseIf EastWestVelocity < 0 Then
                     'if x is negative:
                     'bearing = 270 - arctan ( y / x ) * 180 / PI
-                    WestBearing = New Azimuth(270 - Math.Atan(NorthSouth2 / EastWest2) * 180 / Math.PI)
+                    WestBearing = New Azimuth(270 - Math.Atan(NorthSouthVelocity / EastWestVelocity) * 180 / Math.PI)
                     ' Example: x = -3, y = 3 gives 270 - (-45) = 315 degrees.
                     RaiseEvent BearingChanged(Me, New AzimuthEventArgs(WestBearing))
                 End If
