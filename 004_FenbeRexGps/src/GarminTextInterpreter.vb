@@ -121,7 +121,7 @@ Friend Class GarminTextInterpreter
                 NorthSouthVelocity = Convert.ToDouble(Receiver.ToLocalCulture(sentence.Substring(46, 4)), CultureInfo.InvariantCulture) / 10
                 ' Speed is the length of the east and north vector. Squaring makes it
                 ' independent of the signs applied below.
-                Speed = New Speed(CType(Math.Sqrt(Math.Pow(EastWestVelocity, 2) + Math.Pow(NorthSouthVelocity, 2)), Double), SpeedUnit.MetersPerSecond)
+                Speed = New Speed(Math.Sqrt(Math.Pow(EastWestVelocity, 2) + Math.Pow(NorthSouthVelocity, 2)), SpeedUnit.MetersPerSecond)
                 RaiseEvent SpeedChanged(Me, New SpeedEventArgs(Speed))
                 ' The signs must be applied before the bearing, which needs the quadrant.
                 If EastWest.ToUpper(CultureInfo.InvariantCulture) = "W" Then EastWestVelocity = -EastWestVelocity
@@ -236,7 +236,6 @@ Friend Class GarminTextInterpreter
                 lastSuccessfullyParsed = searchPos
             End While
         Catch ex As Exception
-            Dim MSG = ex.Message
             ' The wrapped exception carries the last sentence taken from the data. That text
             ' may be left over from an earlier call.
             Throw New ParsingException("Error while parsing raw data from the GPS device.", ex, pLastProcessedSentence)
