@@ -381,7 +381,7 @@ Public Class Position : Implements IFormattable
             ' 1000 m at 10 m/s is 100 s, or 1,000,000,000 ticks. A zero speed makes the
             ' quotient infinite or NaN; CLng then throws OverflowException, which surfaces
             ' wrapped in a GpsException.
-            Return New TimeSpan(CLng((distance / metersPerSecond) * 10000000L))
+            Return New TimeSpan(CLng((distance / metersPerSecond) * TimeSpan.TicksPerSecond))
         Catch ex As Exception
             Throw New GpsException("Error while calculating time to given destination.", ex)
         End Try
