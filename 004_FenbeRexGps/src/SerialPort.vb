@@ -62,10 +62,10 @@ Friend NotInheritable Class SerialPort
     Private lTimeout As Integer = 70
     Private bReceiveBuffer() As Byte
 
-    Private Const CEIsBreak As Integer = 16
+    Private Const CE_BREAK As Integer = 16
     Private Const CE_FRAME As Integer = 8
     Private Const CE_IOE As Integer = 1024
-    Private Const CElMode As Integer = 32768
+    Private Const CE_MODE As Integer = 32768
     Private Const CE_OVERRUN As Integer = 2
     Private Const CE_RXOVER As Integer = 1
     Private Const CE_RXPARITY As Integer = 4
@@ -84,7 +84,7 @@ Friend NotInheritable Class SerialPort
     Private Const ERROR_IO_PENDING As Integer = 997
     Private Const WAIT_OBJECT_0 As Integer = 0
     Private Const ERROR_IO_INCOMPLETE As Integer = 996
-    Private Const WAITlTimeout As Integer = 258
+    Private Const WAIT_TIMEOUT As Integer = 258
     Private Const INFINITE As Integer = -1
 
 
@@ -494,13 +494,13 @@ Friend NotInheritable Class SerialPort
             If Result Then
 
                 If ComEvent Then
-                    If (ComEvent And CEIsBreak) = CEIsBreak Then
+                    If (ComEvent And CE_BREAK) = CE_BREAK Then
                     End If
                     If (ComEvent And CE_FRAME) = CE_FRAME Then
                     End If
                     If (ComEvent And CE_IOE) = CE_IOE Then
                     End If
-                    If (ComEvent And CElMode) = CElMode Then
+                    If (ComEvent And CE_MODE) = CE_MODE Then
                     End If
                     If (ComEvent And CE_OVERRUN) = CE_OVERRUN Then
                     End If
