@@ -411,15 +411,15 @@ Friend NotInheritable Class SerialPort
 
             'Create byte array using the given length
             ReDim bReceiveBuffer(Bytes - 1)
-            Dim iNumberOfBytesToRead As Integer
+            Dim iReadResult As Integer
             Dim iNumberOfBytesRead As Integer
             Dim ol As New OVERLAPPED
 
             'Read from the com port
-            iNumberOfBytesToRead = ReadFile(CreateFileHandle, bReceiveBuffer, Bytes, iNumberOfBytesRead, ol)
+            iReadResult = ReadFile(CreateFileHandle, bReceiveBuffer, Bytes, iNumberOfBytesRead, ol)
 
-            If iNumberOfBytesToRead = 0 Then
-                Throw New ApplicationException("ReadFile error " & iNumberOfBytesToRead.ToString)
+            If iReadResult = 0 Then
+                Throw New ApplicationException("ReadFile error " & iReadResult.ToString)
             End If
 
             'Check for timeout
@@ -442,7 +442,7 @@ Friend NotInheritable Class SerialPort
     ''' </summary>
     Public Sub Write(ByVal Buffer() As Byte)
         Dim iNumberOfBytesWritten As Integer
-        Dim iBytesSent As Integer
+        Dim iWriteResult As Integer
         Dim ol As New OVERLAPPED
         Dim iWError As Integer
 
@@ -453,9 +453,9 @@ Friend NotInheritable Class SerialPort
             ' polled, so incoming data that arrives just before a write is lost.
             PurgeComm(CreateFileHandle, PurgeBuffers.TxClear Or PurgeBuffers.RXClear)
 
-            iBytesSent = WriteFile(CreateFileHandle, Buffer, Buffer.Length, iNumberOfBytesWritten, ol)
+            iWriteResult = WriteFile(CreateFileHandle, Buffer, Buffer.Length, iNumberOfBytesWritten, ol)
 
-            If iBytesSent = 0 Then
+            If iWriteResult = 0 Then
                 iWError = 4
                 Throw New ComponentModel.Win32Exception(Runtime.InteropServices.Marshal.GetLastWin32Error)
             End If
@@ -588,7 +588,7 @@ Friend NotInheritable Class SerialPort
             Dim iPort As Integer
             Dim iBaud As Integer
 
-            Dim iAutoConnectDisable As Integer
+            Dim iBtBrowserEnabled As Integer
 
             Dim regKey As RegistryKey
 
@@ -622,7 +622,7 @@ Friend NotInheritable Class SerialPort
             ' is changed and the port opens as usual.
             regKey = Registry.LocalMachine.OpenSubKey("Software\Widcomm\BtConfig\AutoConnect\" & iPort.ToString.PadLeft(4, "0"c), True)
             If Not regKey Is Nothing Then
-                iAutoConnectDisable = regKey.GetValue("BtBrowserEnabled")
+                iBtBrowserEnabled = regKey.GetValue("BtBrowserEnabled")
                 regKey.SetValue("BtBrowserEnabled", 0)
             End If
 
@@ -637,7 +637,7 @@ Friend NotInheritable Class SerialPort
             If Not regKey Is Nothing Then
                 ' The saved value is written back before the handle is checked, so
                 ' auto-connect is restored whether the open succeeded or failed.
-                regKey.SetValue("BtBrowserEnabled", iAutoConnectDisable)
+                regKey.SetValue("BtBrowserEnabled", iBtBrowserEnabled)
             End If
 
 
