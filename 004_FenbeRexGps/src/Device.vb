@@ -281,14 +281,14 @@ Public NotInheritable Class Device
     Public Overloads Function Equals(ByVal value As Device) As Boolean
         ' Compares only the device type, so two units of the same model on different ports are
         ' equal. The argument must not be Nothing.
-        Return CBool(pDeviceType = value.Type)
+        Return pDeviceType = value.Type
     End Function
 
     Public Overloads Function Equals(ByVal value As String) As Boolean
         ' The stored name is upper-cased and the argument is not. A match therefore requires
         ' an upper-case argument: a name of "Com1" matches "COM1" but not "com1". A name must
         ' have been set before calling this.
-        Return CStr(pName.ToUpper(Globalization.CultureInfo.InvariantCulture)) = value
+        Return pName.ToUpper(Globalization.CultureInfo.InvariantCulture) = value
     End Function
 
     '''<summary>
