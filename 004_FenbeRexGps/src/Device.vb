@@ -224,16 +224,16 @@ Public NotInheritable Class Device
     '''<returns>Array of integers representing the name of the ports.</returns>
     <Obsolete("Use the DeviceSettingsDetector.Detect method instead.  The DeviceSettingsDetector can discover GPS devices much better than this method could.")> _
     Public Function GetAvailableComPorts() As Integer()
-        Dim Result As Integer
+        Dim portNumber As Integer
         Dim ports As Integer() = New Integer() {}
         ' Probes COM1 through COM20. Ports above 20 are never reported.
-        For Result = 1 To 20
-            If ComPortExists(Result) Then
+        For portNumber = 1 To 20
+            If ComPortExists(portNumber) Then
                 ' Grows the array by one for each port found. Example: if only COM1 and COM3
                 ' exist, the result is {1, 3}. If no port is found, the result is an empty
                 ' array, not Nothing.
                 ReDim Preserve ports(ports.Length)
-                ports(ports.Length - 1) = Result
+                ports(ports.Length - 1) = portNumber
             End If
         Next
         Return ports
@@ -598,19 +598,19 @@ Public NotInheritable Class Device
     ''' array of 3 names.
     ''' </summary>
     Private Function GetNames(ByVal value As Type) As String()
-        Dim Result As Integer
+        Dim count As Integer
         ' Reflection order is used as it is. The names are not sorted.
         Dim members As System.Reflection.FieldInfo() = value.GetFields
-        Dim colorNames(members.Length - 1) As String
+        Dim names(members.Length - 1) As String
         For Each member As System.Reflection.FieldInfo In members
             If member.Name <> "value__" Then
-                colorNames(Result) = member.Name
-                Result += 1
+                names(count) = member.Name
+                count += 1
             Else
-                ReDim Preserve colorNames(colorNames.Length - 2)
+                ReDim Preserve names(names.Length - 2)
             End If
         Next
-        Return colorNames
+        Return names
     End Function
 
     '''<summary>
@@ -659,13 +659,13 @@ Public NotInheritable Class Device
             Case FenbeRex.Gps.WaypointType.Garmin100, FenbeRex.Gps.WaypointType.Garmin101, FenbeRex.Gps.WaypointType.Garmin102, _
                   FenbeRex.Gps.WaypointType.Garmin105, FenbeRex.Gps.WaypointType.Garmin106, FenbeRex.Gps.WaypointType.Garmin150, FenbeRex.Gps.WaypointType.Garmin151, _
                   FenbeRex.Gps.WaypointType.Garmin152, FenbeRex.Gps.WaypointType.Garmin154
-                Dim colorNames(0) As String
-                colorNames(0) = "(Not supported)"
-                Return colorNames
+                Dim names(0) As String
+                names(0) = "(Not supported)"
+                Return names
             Case Else
-                Dim colorNames(0) As String
-                colorNames(0) = "(Unknown)"
-                Return colorNames
+                Dim names(0) As String
+                names(0) = "(Unknown)"
+                Return names
         End Select
     End Function
     '''<summary>
@@ -680,9 +680,9 @@ Public NotInheritable Class Device
         ' "(Unknown)".
         Select Case Me.WaypointType
             Case FenbeRex.Gps.WaypointType.Garmin151, FenbeRex.Gps.WaypointType.Garmin150, FenbeRex.Gps.WaypointType.Garmin100, FenbeRex.Gps.WaypointType.Garmin152
-                Dim colorNames(0) As String
-                colorNames(0) = "(Not supported)"
-                Return colorNames
+                Dim names(0) As String
+                names(0) = "(Not supported)"
+                Return names
             Case FenbeRex.Gps.WaypointType.Garmin101
                 Return GetNames(GetType(WaypointSymbolGarmin8Bit))
             Case FenbeRex.Gps.WaypointType.Garmin103, FenbeRex.Gps.WaypointType.Garmin107
@@ -692,9 +692,9 @@ Public NotInheritable Class Device
                  FenbeRex.Gps.WaypointType.Garmin154, FenbeRex.Gps.WaypointType.Garmin155
                 Return GetNames(GetType(WaypointSymbolGarmin16Bit))
             Case Else
-                Dim colorNames(0) As String
-                colorNames(0) = "(Unknown)"
-                Return colorNames
+                Dim names(0) As String
+                names(0) = "(Unknown)"
+                Return names
         End Select
     End Function
 
