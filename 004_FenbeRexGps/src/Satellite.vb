@@ -35,12 +35,10 @@ Public NotInheritable Class Satellite
 
     ' Event-Raisers
     Friend Sub SetAzimuth(ByVal value As Double)
-        Dim tempAzimuth As Azimuth = pAzimuth
         ' No event is raised when the value is unchanged. The other setters follow the same
         ' rule.
-        If tempAzimuth.Equals(value) Then Exit Sub
-        tempAzimuth.DecimalDegrees = value
-        tempAzimuth = Nothing
+        If pAzimuth.Equals(value) Then Exit Sub
+        pAzimuth.DecimalDegrees = value
 
         ' Handler exceptions are wrapped and passed to ErrorOccurred so they do not reach the
         ' caller applying receiver data. Handlers after the failing one are not called for
@@ -52,10 +50,8 @@ Public NotInheritable Class Satellite
         End Try
     End Sub
     Friend Sub SetElevation(ByVal value As Double)
-        Dim tempElevation As Angle = pElevation
-        If tempElevation.Equals(value) Then Exit Sub
-        tempElevation.DecimalDegrees = value
-        tempElevation = Nothing
+        If pElevation.Equals(value) Then Exit Sub
+        pElevation.DecimalDegrees = value
 
         Try
             RaiseEvent ElevationChanged(Me, New SatelliteEventArgs(Me))
@@ -100,10 +96,8 @@ Public NotInheritable Class Satellite
         End Try
     End Sub
     Friend Sub SetSignalToNoiseRatio(ByVal value As Int32)
-        Dim tempSignalToNoiseRatio As SignalToNoiseRatio = pSignalToNoiseRatio
-        If tempSignalToNoiseRatio.Equals(value) Then Exit Sub
-        tempSignalToNoiseRatio.SetValue(value)
-        tempSignalToNoiseRatio = Nothing
+        If pSignalToNoiseRatio.Equals(value) Then Exit Sub
+        pSignalToNoiseRatio.SetValue(value)
 
         Try
             RaiseEvent SignalToNoiseRatioChanged(Me, New SatelliteEventArgs(Me))
