@@ -73,11 +73,11 @@ Public NotInheritable Class DilutionOfPrecision
         ' The rating is captured before assigning so that a crossing of a rating boundary can
         ' be detected. For example, 5 to 7 moves from Good to Moderate and raises both events,
         ' while 4 to 5 raises only ValueChanged.
-        Dim temp As DilutionOfPrecisionRating = Me.Rating
+        Dim previousRating As DilutionOfPrecisionRating = Me.Rating
         pValue = Value
         ' ValueChanged always fires before RatingChanged, and both see the new value.
         RaiseEvent ValueChanged(Me, New DilutionOfPrecisionEventArgs(Me))
-        If Not Rating = temp Then
+        If Not Rating = previousRating Then
             RaiseEvent RatingChanged(Me, New DilutionOfPrecisionEventArgs(Me))
 
         End If

@@ -412,13 +412,13 @@ Public NotInheritable Class SatelliteCollection
 
     Friend ReadOnly Property TotalSignalStrength() As Integer
         Get
-            Dim i As Integer
+            Dim total As Integer
             For Each s As Satellite In Items
                 ' Only satellites with a code above zero are summed. For example, three such
                 ' satellites at 30, 35 and 40 give 105.
-                i += s.SignalToNoiseRatio.Value
+                total += s.SignalToNoiseRatio.Value
             Next
-            Return i
+            Return total
         End Get
     End Property
 
