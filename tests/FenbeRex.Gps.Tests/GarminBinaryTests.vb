@@ -162,7 +162,7 @@ Public Class GarminBinaryTests
         Dim changes As Integer
         AddHandler gps.Device.ProtocolChanged, Sub(s, e) changes += 1
         Assert.True(gps.NmeaInterpreter.GetRecognizedPosition(packet).Index > -1)
-        Assert.Equal(0, DirectCast(gps.NmeaInterpreter, IGpsDataInterpreter).Parse(packet, False))
+        Assert.Equal(0, gps.NmeaInterpreter.Parse(packet, False))
         Assert.Equal(Protocol.GarminBinary, gps.Device.Protocol)
         Assert.Equal(0, changes)
     End Sub
