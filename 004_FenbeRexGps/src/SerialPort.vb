@@ -34,7 +34,7 @@ Friend NotInheritable Class SerialPort
     Private COMStatus As COMSTAT
     Private IsBreak As Boolean = False
     Private bIsCDHolding As Boolean = False
-    Private CreateFileHandle As Integer = -1
+    Private CreateFileHandle As Integer = INVALID_HANDLE_VALUE
 
     Private bIsCTSHolding As Boolean = False
     Private bIsDSRHolding As Boolean = False
