@@ -439,14 +439,11 @@ Public Class Position : Implements IFormattable
             Dim radiusOfCurvature As Double = rho * (latitudeChange / (latitudeChange + longitudeChange)) + nu * (longitudeChange / (latitudeChange + longitudeChange))
             Dim sinHalfLatitudeChange As Double = Math.Sin(latitudeChange / 2)
             Dim sinHalfLongitudeChange As Double = Math.Sin(longitudeChange / 2)
-            ' semiMajorAxis is reused here for the haversine term, so the axis value it held
-            ' is gone after this line. Anything that needs the axis must read it before this
-            ' point.
-            semiMajorAxis = Math.Pow(sinHalfLatitudeChange, 2) + Math.Cos(firstLatitude) * Math.Cos(secondLatitude) * Math.Pow(sinHalfLongitudeChange, 2)
+            Dim haversine As Double = Math.Pow(sinHalfLatitudeChange, 2) + Math.Cos(firstLatitude) * Math.Cos(secondLatitude) * Math.Pow(sinHalfLongitudeChange, 2)
             ' Rounding can push the haversine term slightly above 1, and Asin returns NaN
             ' there, so Min clamps it. Example: two points 90° apart on the equator give a
             ' term of 0.5 and a central angle of π/2.
-            centralAngle = 2 * Math.Asin(Math.Min(1, Math.Sqrt(semiMajorAxis)))
+            centralAngle = 2 * Math.Asin(Math.Min(1, Math.Sqrt(haversine)))
             radialDistance = radiusOfCurvature * centralAngle
             ' Covers identical points, where the weighted radius above is 0/0.
             If Double.IsNaN(radialDistance) Then radialDistance = 0
